@@ -1,0 +1,118 @@
+' Test helpers: an installed copy made through the setup stand-in, a database query, and a
+' timer that answers the modal dialogs that a path opens.
+Imports System.Data.OleDb
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Helpers
+
+    Public ReadOnly Property EhshellConfig As String = "/usr/share/Microsoft/eHome/ehshell.config"
+
+    Sub New()
+        ' Keeps the tests off the machine's registry.
+        Dim strRegistry As String = Path.Combine(Path.GetTempPath(), "dvdtests-registry-" & Diagnostics.Process.GetCurrentProcess().Id)
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", strRegistry)
+    End Sub
+
+    ''' <summary>
+    ''' Installs into a new folder through the setup stand-in, in English unless a /Language comes
+    ''' later; returns the folder.
+    ''' </summary>
+    Public Function Install(ParamArray aryParameters As String()) As String
+        Dim strTarget As String = Path.Combine(Path.GetTempPath(), "dvdtests-" & Guid.NewGuid().ToString("N")) & "/"
+        Directory.CreateDirectory(strTarget)
+        Answering(Sub() Setup.Setup.Main({strTarget, "/Language=en"}.Concat(aryParameters).ToArray()))
+        Return strTarget
+    End Function
+
+    ''' <summary>
+    ''' Three titles: Alpha (1999, Drama, Ann, R, online, 8) and Gamma (1999, Drama, Ann, unrated,
+    ''' online, 7), Beta (2001, Comedy, Bob, PG, offline disc 3, watched, 6); Al plays in Alpha and
+    ''' Beta, Bea in Alpha and Gamma, Cy in Beta.
+    ''' </summary>
+    Public Sub Seed(ByVal strTarget As String)
+        Execute(strTarget,
+            "INSERT INTO tblGenres (nvcName) VALUES ('Drama')", "INSERT INTO tblGenres (nvcName) VALUES ('Comedy')",
+            "INSERT INTO tblDirectors (nvcName, nvcUrl) VALUES ('Ann', '')", "INSERT INTO tblDirectors (nvcName, nvcUrl) VALUES ('Bob', '')",
+            "INSERT INTO tblCertifications (nvcName) VALUES ('Unrated')", "INSERT INTO tblCertifications (nvcName) VALUES ('PG')", "INSERT INTO tblCertifications (nvcName) VALUES ('R')",
+            "INSERT INTO tblActors (nvcName, nvcUrl, intImageWidth, intImageHeight) VALUES ('Al', '', 0, 0)",
+            "INSERT INTO tblActors (nvcName, nvcUrl, intImageWidth, intImageHeight) VALUES ('Bea', '', 0, 0)",
+            "INSERT INTO tblActors (nvcName, nvcUrl, intImageWidth, intImageHeight) VALUES ('Cy', '', 0, 0)",
+            "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, intGenre, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, nvcUrl, nvcTrailerUrl, bitOnline, intOfflineNumber, nvcTagLine, bitWatched, intCertification, nvcCertificationCause) VALUES ('Alpha', 'Alpha O', 'About Alpha', 'Ann', 1, 1999, #2006-05-01#, 8, 101, 1, '', '', 0, 0, '', 'http://trailer/alpha', True, 0, 'It''s first', False, 3, 'Rated R for fun')",
+            "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, intGenre, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, nvcUrl, nvcTrailerUrl, bitOnline, intOfflineNumber, nvcTagLine, bitWatched, intCertification, nvcCertificationCause) VALUES ('Beta', 'Beta O', 'About Beta', 'Bob', 2, 2001, NULL, 6, 95, 2, '', '', 0, 0, '', '', False, 3, 'Second', True, 2, '')",
+            "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, intGenre, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, nvcUrl, nvcTrailerUrl, bitOnline, intOfflineNumber, nvcTagLine, bitWatched, intCertification, nvcCertificationCause) VALUES ('Gamma', 'Gamma O', 'About Gamma', 'Ann', 1, 1999, #5/2/2007#, 7, 88, 1, '', '', 0, 0, '', '', True, 0, 'Third', False, 1, '')",
+            "INSERT INTO tblTitleActor (intTitle, intActor) VALUES (1, 1)", "INSERT INTO tblTitleActor (intTitle, intActor) VALUES (1, 2)",
+            "INSERT INTO tblTitleActor (intTitle, intActor) VALUES (2, 1)", "INSERT INTO tblTitleActor (intTitle, intActor) VALUES (2, 3)",
+            "INSERT INTO tblTitleActor (intTitle, intActor) VALUES (3, 2)")
+    End Sub
+
+    ''' <summary>The first column of each row that the query gives.</summary>
+    Public Function Column(ByVal strTarget As String, ByVal strSql As String) As List(Of Object)
+        Dim objConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strTarget & "dvdcollection.mdb")
+        objConnection.Open()
+        Dim objCommand As OleDbCommand = objConnection.CreateCommand()
+        objCommand.CommandText = strSql
+        Dim objReader As OleDbDataReader = objCommand.ExecuteReader()
+        Dim lstValues As New List(Of Object)
+        While objReader.Read()
+            lstValues.Add(objReader.GetValue(0))
+        End While
+        objReader.Close()
+        objConnection.Close()
+        Return lstValues
+    End Function
+
+    Public Sub Execute(ByVal strTarget As String, ParamArray aryStatements As String())
+        Dim objConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strTarget & "dvdcollection.mdb")
+        objConnection.Open()
+        For Each strSql As String In aryStatements
+            Dim objCommand As OleDbCommand = objConnection.CreateCommand()
+            objCommand.CommandText = strSql
+            objCommand.ExecuteNonQuery()
+        Next
+        objConnection.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Runs the action while a timer closes each modal dialog that it opens: an input box gets
+    ''' strInput, a message box the answer. Returns the texts of the dialogs, in order.
+    ''' </summary>
+    Public Function Answering(ByVal objAction As Action, Optional ByVal objAnswer As DialogResult = DialogResult.OK, Optional ByVal strInput As String = Nothing) As List(Of String)
+        Dim lstSeen As New List(Of String)
+        Dim objTimer As New Timer With {.Interval = 50}
+        AddHandler objTimer.Tick,
+            Sub()
+                For Each objForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                    If Not objForm.Modal OrElse Not objForm.Visible Then Continue For
+                    Dim objText As FieldInfo = objForm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    Dim objBox As TextBox = objForm.Controls.OfType(Of TextBox)().FirstOrDefault()
+                    If objText IsNot Nothing Then
+                        lstSeen.Add(CStr(objText.GetValue(objForm)))
+                        objForm.DialogResult = objAnswer
+                    ElseIf objBox IsNot Nothing AndAlso strInput IsNot Nothing Then
+                        lstSeen.Add(objForm.Text)
+                        objBox.Text = strInput
+                        objForm.DialogResult = DialogResult.OK
+                    End If
+                Next
+            End Sub
+        objTimer.Start()
+        Try
+            objAction()
+        Finally
+            objTimer.Stop()
+            objTimer.Dispose()
+        End Try
+        Return lstSeen
+    End Function
+
+    Public Function CallPrivate(ByVal objTarget As Object, ByVal strName As String, ParamArray aryArguments As Object()) As Object
+        Return objTarget.GetType().GetMethod(strName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(objTarget, aryArguments)
+    End Function
+
+    Public Function Field(Of T)(ByVal objTarget As Object, ByVal strName As String) As T
+        Return CType(objTarget.GetType().GetField(strName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.IgnoreCase).GetValue(objTarget), T)
+    End Function
+
+End Module

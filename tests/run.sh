@@ -1,0 +1,13 @@
+#!/usr/bin/env bash
+# Builds everything and runs all the tests under Mono, on a virtual display with a window manager.
+set -uo pipefail
+cd "$(dirname "$0")/.."
+dotnet build dvdcollection.sln -v q -nologo || exit 1
+export MONO_IOMAP=all
+runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+xvfb-run -a -s "-screen 0 1024x768x24" bash -c "twm & sleep 1; mono '$runner' tests/bin/Debug/net48/Tests.dll -parallel none" | tee /tmp/dvdtests.log
+status=${PIPESTATUS[0]}
+summary=$(grep -o "Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*" /tmp/dvdtests.log | tail -1)
+read -r total errors failed skipped <<<"$(echo "$summary" | grep -o "[0-9]*" | tr '\n' ' ')"
+[ -n "${total:-}" ] && echo "$((total - errors - failed - skipped)) passed, $((errors + failed)) failed, $skipped skipped"
+exit "$status"
