@@ -22,9 +22,29 @@ Public Module Helpers
     Public Function Install(ParamArray aryParameters As String()) As String
         Dim strTarget As String = Path.Combine(Path.GetTempPath(), "dvdtests-" & Guid.NewGuid().ToString("N")) & "/"
         Directory.CreateDirectory(strTarget)
-        Answering(Sub() Setup.Setup.Main({strTarget, "/Language=en"}.Concat(aryParameters).ToArray()))
+        InstallInto(strTarget, aryParameters)
         Return strTarget
     End Function
+
+    ''' <summary>Installs into the folder; returns the messages that the installer showed.</summary>
+    Public Function InstallInto(ByVal strTarget As String, ParamArray aryParameters As String()) As List(Of String)
+        Return Answering(Sub() Setup.Setup.Main({strTarget, "/Language=en"}.Concat(aryParameters).ToArray()))
+    End Function
+
+    ''' <summary>
+    ''' Runs the action with Media Center's ehshell.config holding the text (none when Nothing), and
+    ''' puts back what was there.
+    ''' </summary>
+    Public Sub WithEhshell(ByVal strConfig As String, ByVal objAction As Action)
+        Dim strSaved As String = If(File.Exists(EhshellConfig), File.ReadAllText(EhshellConfig), Nothing)
+        Try
+            Directory.CreateDirectory(Path.GetDirectoryName(EhshellConfig))
+            If strConfig Is Nothing Then File.Delete(EhshellConfig) Else File.WriteAllText(EhshellConfig, strConfig)
+            objAction()
+        Finally
+            If strSaved Is Nothing Then File.Delete(EhshellConfig) Else File.WriteAllText(EhshellConfig, strSaved)
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Three titles: Alpha (1999, Drama, Ann, R, online, 8) and Gamma (1999, Drama, Ann, unrated,

@@ -279,10 +279,13 @@ Imports System.IO
     End Function
 
     ''' <summary>
-    ''' A missing file is not an error; nothing else is removed here.
+    ''' Removes the copy from whichever of Install's folders (English, German, French) holds it. A
+    ''' missing file is not an error; nothing else is removed here.
     ''' </summary>
     Public Overloads Overrides Sub Uninstall(ByVal savedState As System.Collections.IDictionary)
-        If File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.Programs) & "\Accessories\Media Center\Media Center Programs\My DVD Collection.mcl") Then File.Delete(Environment.GetFolderPath(Environment.SpecialFolder.Programs) & "\Accessories\Media Center\Media Center Programs\My DVD Collection.mcl")
+        For Each strFolder As String In {"\Accessories\Media Center\Media Center Programs", "\Zubehör\Media Center\Media Center-Programme", "\Accessoires\Media Center\Programmes Media Center"}
+            If File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.Programs) & strFolder & "\My DVD Collection.mcl") Then File.Delete(Environment.GetFolderPath(Environment.SpecialFolder.Programs) & strFolder & "\My DVD Collection.mcl")
+        Next
     End Sub
 
     ''' <summary>
