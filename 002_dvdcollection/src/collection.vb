@@ -805,7 +805,7 @@ Public Class collection
                 objCommand.CommandText = "SELECT DISTINCT tblGenres.intId, tblGenres.nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, -1 As intRating, '' As nvcTagLine FROM tblGenres, tblTitles WHERE tblTitles.intGenre = tblGenres.intId" & strAdditionalSQL & _
                 " ORDER BY " & strSafeOrderBy & " " & strSafeOrderDirection & ";"
             Case "Years"
-                objCommand.CommandText = "SELECT DISTINCT intProductionYear As intID, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, -1 As intRating, '' As nvcTagLine FROM tblTitles WHERE tblTitles.intId <> 0" & strAdditionalSQL & _
+                objCommand.CommandText = "SELECT DISTINCT intProductionYear As intID, intProductionYear As nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, -1 As intRating, '' As nvcTagLine FROM tblTitles WHERE tblTitles.intId <> 0" & strAdditionalSQL & _
                 " ORDER BY " & strSafeOrderBy & " " & strSafeOrderDirection & ";"
         End Select
 
