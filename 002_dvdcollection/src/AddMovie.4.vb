@@ -394,9 +394,9 @@ Partial Public Class AddMovie
                     Dim strCoverPath As String
                     strCoverPath = OpenCoverFile.FileName
                     If strCoverPath <> "" Then
-                        ' Keeps the folder part, including the trailing backslash, so the folder
+                        ' Keeps the folder part, including the trailing separator, so the folder
                         ' browser opens where the cover was picked.
-                        strCoverPath = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\"))
+                        strCoverPath = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, Path.DirectorySeparatorChar))
                     End If
 
                     SelectVideoFolder.SelectedPath = strCoverPath
@@ -406,10 +406,14 @@ Partial Public Class AddMovie
                                 ' Cancel keeps the existing folder.jpg; either way FileName then
                                 ' points to it.
                                 If MsgBox("There is already a folder.jpg file location in the selected folder. Click OK to overwrite the folder.jpg with the imported cover. Click Cancel to use the already located folder.jpg", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
-                                    picCover.Image.Save(SelectVideoFolder.SelectedPath & "\folder.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    Using objCoverFile As Stream = File.Create(SelectVideoFolder.SelectedPath & "\folder.jpg")
+                                        picCover.Image.Save(objCoverFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    End Using
                                 End If
                             Else
-                                picCover.Image.Save(SelectVideoFolder.SelectedPath & "\folder.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                Using objCoverFile As Stream = File.Create(SelectVideoFolder.SelectedPath & "\folder.jpg")
+                                    picCover.Image.Save(objCoverFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                End Using
                             End If
                             OpenCoverFile.FileName = SelectVideoFolder.SelectedPath & "\folder.jpg"
                         End If
@@ -428,8 +432,11 @@ Partial Public Class AddMovie
                             Dim strGuid As String
                             strGuid = Guid.NewGuid.ToString()
                             ' A new GUID name keeps offline covers in the shared Covers folder
-                            ' from overwriting each other.
-                            picCover.Image.Save(GetInstallPath() & "Covers\" & strGuid & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                            ' from overwriting each other. A stream opened by File takes the install
+                            ' path's backslashes the way the other file calls do.
+                            Using objCoverFile As Stream = File.Create(GetInstallPath() & "Covers\" & strGuid & ".jpg")
+                                picCover.Image.Save(objCoverFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            End Using
                             OpenCoverFile.FileName = GetInstallPath() & "Covers\" & strGuid & ".jpg"
                         End If
 
@@ -447,7 +454,7 @@ Partial Public Class AddMovie
                     Dim strCoverPath As String
                     strCoverPath = OpenCoverFile.FileName
                     If strCoverPath <> "" Then
-                        strCoverPath = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\"))
+                        strCoverPath = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, Path.DirectorySeparatorChar))
                     End If
 
                     SelectVideoFolder.SelectedPath = strCoverPath

@@ -15,14 +15,14 @@ Partial Public Class AddMovie
                 ' Use the name of the folder that holds the cover file
                 Dim strTemp As String = OpenCoverFile.FileName
                 If strTemp <> "" Then
-                    ' Keeps everything before the last backslash, so C:\Movies\Alien\cover.jpg
-                    ' becomes C:\Movies\Alien.
-                    strTemp = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\") - 1)
+                    ' Keeps everything before the last separator, so /films/Alien/cover.jpg
+                    ' becomes /films/Alien.
+                    strTemp = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, IO.Path.DirectorySeparatorChar) - 1)
                 End If
                 If strTemp <> "" Then
-                    ' Keeps the last path segment, so C:\Movies\Alien gives Alien. If no backslash
-                    ' is left, as with C:, the whole string stays.
-                    strTemp = Mid(strTemp, InStrRev(strTemp, "\") + 1, Len(strTemp) - InStrRev(strTemp, "\"))
+                    ' Keeps the last path segment, so /films/Alien gives Alien. If no separator is
+                    ' left, the whole string stays.
+                    strTemp = Mid(strTemp, InStrRev(strTemp, IO.Path.DirectorySeparatorChar) + 1, Len(strTemp) - InStrRev(strTemp, IO.Path.DirectorySeparatorChar))
                 End If
                 txtSearch.Text = strTemp
             End If

@@ -99,7 +99,9 @@ Partial Public Class AddMovie
                             ' The file is named after the database id, so the same director always
                             ' maps to one file. The Photos folder must already exist under the
                             ' install path.
-                            picActor.Image.Save(path & "Photos\Director" & intDirectorId & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                            Using objPhotoFile As Stream = File.Create(path & "Photos\Director" & intDirectorId & ".jpg")
+                                picActor.Image.Save(objPhotoFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            End Using
                             intDirectorImageWidth = picActor.Image.Width
                             intDirectorImageHeight = picActor.Image.Height
                             'save it in database
@@ -203,7 +205,9 @@ Partial Public Class AddMovie
                                     lblStatus.Text = Replace(Replace(LocalizationString(10070), "%1", intA + 1), "%2", lstActors.Items.Count)
                                     Application.DoEvents()
                                     picActor.Image = Image.FromStream(objSourceCode.OpenRead(strPictureUrl))
-                                    picActor.Image.Save(path & "Photos\Actor" & intActorID & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    Using objPhotoFile As Stream = File.Create(path & "Photos\Actor" & intActorID & ".jpg")
+                                        picActor.Image.Save(objPhotoFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    End Using
                                     intActorImageWidth = picActor.Image.Width
                                     intActorImageHeight = picActor.Image.Height
                                     'save it in database

@@ -131,7 +131,7 @@ Partial Public Class AddMovie
                             ' Naming the file by director id gives each director their own photo
                             ' file.
                             clsWebClient.DownloadFile(strImageUrl, strInstallPath & "Photos\Director" & intDirector & ".jpg")
-                            picActor.Image = Image.FromFile(strInstallPath & "Photos\Director" & intDirector & ".jpg")
+                            picActor.Image = Image.FromStream(IO.File.OpenRead(strInstallPath & "Photos\Director" & intDirector & ".jpg"))
 
                             Dim intImageWidth, intImageHeight As Integer
                             Dim strUpdateActor As String

@@ -206,9 +206,8 @@ Partial Public Class AddMovie
                             ' The stored path is kept on the dialog so the cover can be saved
                             ' again without being picked a second time.
                             OpenCoverFile.FileName = rdrTitles.GetString(8)
-                            ' Image.FromFile keeps the cover file open for as long as the image is
-                            ' in use.
-                            picCover.Image = Image.FromFile(OpenCoverFile.FileName)
+                            ' The image keeps the cover file open for as long as it is in use.
+                            picCover.Image = Image.FromStream(IO.File.OpenRead(OpenCoverFile.FileName))
                         Else
                             picCover.Image = Nothing
                         End If

@@ -30,23 +30,25 @@ Friend Module JetSql
         Dim objResult As New Text.StringBuilder
         Dim intParameter As Integer = 0
         Dim intPosition As Integer = 0
-        For Each objLiteral As Match In rexLiteral.Matches(strSql & "''")
-            Dim strCode As String = strSql.Substring(intPosition, Math.Min(objLiteral.Index, strSql.Length) - intPosition)
-            strCode = rexDate.Replace(strCode, Function(m) "'" & Date.Parse(m.Groups(1).Value, Globalization.CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss") & "'")
-            strCode = rexTrue.Replace(strCode, "-1")
-            strCode = rexFalse.Replace(strCode, "0")
-            strCode = rexCounter.Replace(strCode, "INTEGER PRIMARY KEY AUTOINCREMENT")
-            strCode = rexMemo.Replace(strCode, "TEXT")
-            While strCode.Contains("?")
-                Dim intMark As Integer = strCode.IndexOf("?"c)
-                strCode = strCode.Substring(0, intMark) & "@p" & intParameter & strCode.Substring(intMark + 1)
-                intParameter += 1
-            End While
-            objResult.Append(strCode)
-            If objLiteral.Index < strSql.Length Then objResult.Append(objLiteral.Value)
-            intPosition = Math.Min(objLiteral.Index + objLiteral.Length, strSql.Length)
+        For Each objLiteral As Match In rexLiteral.Matches(strSql)
+            objResult.Append(TranslateCode(strSql.Substring(intPosition, objLiteral.Index - intPosition), intParameter)).Append(objLiteral.Value)
+            intPosition = objLiteral.Index + objLiteral.Length
         Next
-        Return objResult.ToString()
+        Return objResult.Append(TranslateCode(strSql.Substring(intPosition), intParameter)).ToString()
+    End Function
+
+    Private Function TranslateCode(ByVal strCode As String, ByRef intParameter As Integer) As String
+        strCode = rexDate.Replace(strCode, Function(m) "'" & Date.Parse(m.Groups(1).Value, Globalization.CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss") & "'")
+        strCode = rexTrue.Replace(strCode, "-1")
+        strCode = rexFalse.Replace(strCode, "0")
+        strCode = rexCounter.Replace(strCode, "INTEGER PRIMARY KEY AUTOINCREMENT")
+        strCode = rexMemo.Replace(strCode, "TEXT")
+        While strCode.Contains("?")
+            Dim intMark As Integer = strCode.IndexOf("?"c)
+            strCode = strCode.Substring(0, intMark) & "@p" & intParameter & strCode.Substring(intMark + 1)
+            intParameter += 1
+        End While
+        Return strCode
     End Function
 
     ''' <summary>
