@@ -150,7 +150,7 @@ Public Class Web
         objBody.Append("<div><b>Plot Outline:</b> " & HttpUtility.HtmlEncode(objFilm("plot").InnerText) & "<br></div>")
         objBody.Append("<div><b>Runtime:</b> " & objFilm.GetAttribute("runtime") & " min<br></div>")
         If objFilm.GetAttribute("cause") <> "" Then
-            objBody.Append("<div><b><a href=""/mpaa"">MPAA</a>:</b> " & HttpUtility.HtmlEncode(objFilm.GetAttribute("cause")) & " <br></div>")
+            objBody.Append("<div><b><a href=""/mpaa"">MPAA</a>:</b> " & HttpUtility.HtmlEncode(objFilm.GetAttribute("cause")) & "<br></div>")
         End If
         If objFilm.GetAttribute("mpaa") <> "" Then
             objBody.Append("<div><b>Certification:</b> <a href=""/List?certificates=USA:" & objFilm.GetAttribute("mpaa") & "&&heading=14;USA;" & objFilm.GetAttribute("mpaa") & """>USA:" & objFilm.GetAttribute("mpaa") & "</a></div>")
