@@ -95,24 +95,38 @@ Public Module Helpers
     End Sub
 
     ''' <summary>
-    ''' Runs the action while a timer closes each modal dialog that it opens: an input box gets
-    ''' strInput, a message box the answer. Returns the texts of the dialogs, in order.
+    ''' Runs the action while a timer closes each modal dialog that it opens: a message box gets the
+    ''' answer, an input box strInput, any other dialog objDialog (its accept button or OK when there is
+    ''' none). Returns
+    ''' the texts of the message and input boxes, in order.
     ''' </summary>
-    Public Function Answering(ByVal objAction As Action, Optional ByVal objAnswer As DialogResult = DialogResult.OK, Optional ByVal strInput As String = Nothing) As List(Of String)
+    Public Function Answering(ByVal objAction As Action, Optional ByVal objAnswer As DialogResult = DialogResult.OK, Optional ByVal strInput As String = Nothing, Optional ByVal objDialog As Action(Of Form) = Nothing) As List(Of String)
         Dim lstSeen As New List(Of String)
+        Dim lstHandled As New HashSet(Of Form)
+        Dim lstSeenTicks As New Dictionary(Of Form, Integer)
         Dim objTimer As New Timer With {.Interval = 50}
         AddHandler objTimer.Tick,
             Sub()
                 For Each objForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
                     If Not objForm.Modal OrElse Not objForm.Visible Then Continue For
                     Dim objText As FieldInfo = objForm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                    Dim objBox As TextBox = objForm.Controls.OfType(Of TextBox)().FirstOrDefault()
                     If objText IsNot Nothing Then
+                        If Not lstHandled.Add(objForm) Then Continue For
                         lstSeen.Add(CStr(objText.GetValue(objForm)))
                         objForm.DialogResult = objAnswer
-                    ElseIf objBox IsNot Nothing AndAlso strInput IsNot Nothing Then
+                    ElseIf strInput IsNot Nothing AndAlso objForm.Controls.OfType(Of TextBox)().Any() Then
+                        If Not lstHandled.Add(objForm) Then Continue For
                         lstSeen.Add(objForm.Text)
-                        objBox.Text = strInput
+                        objForm.Controls.OfType(Of TextBox)().First().Text = strInput
+                        objForm.DialogResult = DialogResult.OK
+                    ElseIf objDialog IsNot Nothing Then
+                        If lstHandled.Add(objForm) Then objDialog(objForm)
+                    ElseIf objForm.AcceptButton IsNot Nothing Then
+                        ' A file or folder dialog fills its view on a worker first: its button is
+                        ' pressed once, half a second after it shows.
+                        lstSeenTicks(objForm) = If(lstSeenTicks.ContainsKey(objForm), lstSeenTicks(objForm), 0) + 1
+                        If lstSeenTicks(objForm) = 10 Then objForm.AcceptButton.PerformClick()
+                    Else
                         objForm.DialogResult = DialogResult.OK
                     End If
                 Next

@@ -4,8 +4,13 @@ set -uo pipefail
 cd "$(dirname "$0")/.."
 dotnet build dvdcollection.sln -v q -nologo || exit 1
 export MONO_IOMAP=all
+# The web stand-in answers for the four sites that the window reads, as their proxy.
+mono stubs/Web/bin/Debug/net48/Web.exe 18089 > /tmp/dvdweb.log 2>&1 &
+web=$!
+trap 'kill $web' EXIT
+export http_proxy=http://127.0.0.1:18089
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-xvfb-run -a -s "-screen 0 1024x768x24" bash -c "twm & sleep 1; mono '$runner' tests/bin/Debug/net48/Tests.dll -parallel none" | tee /tmp/dvdtests.log
+xvfb-run -a -s "-screen 0 1024x768x24" bash -c "twm & sleep 1; timeout 900 mono '$runner' tests/bin/Debug/net48/Tests.dll -parallel none ${XUNIT_ARGS:-}" | tee /tmp/dvdtests.log
 status=${PIPESTATUS[0]}
 summary=$(grep -o "Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*" /tmp/dvdtests.log | tail -1)
 read -r total errors failed skipped <<<"$(echo "$summary" | grep -o "[0-9]*" | tr '\n' ' ')"
