@@ -93,7 +93,7 @@ Public Class CollectionTests
         Seed(strTarget)
         Dim objCollection As New collection()
         SetSetting(strTarget, "DisableParentalControls", "true")
-        WithEhshell(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/ehshell.config")),
+        WithEhshell(File.ReadAllText(Stub("ehshell.config")),
             Sub()
                 Assert.True(objCollection.IsTitleAllowed(3))
                 Assert.True(objCollection.IsPinCorrect("1234"))
@@ -139,14 +139,9 @@ Public Class CollectionTests
         Assert.StartsWith("Daemon Tools was not found", objCollection.MountISOFile("/films/a.iso"))
         Dim strLog As String = strTarget & "daemon.log"
         Environment.SetEnvironmentVariable("DAEMON_LOG", strLog)
-        SetSetting(strTarget, "D-Tools", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/daemon/daemon")))
+        SetSetting(strTarget, "D-Tools", Stub("daemon/daemon"))
         Assert.Equal("", objCollection.MountISOFile("/films/a ""b"".iso"))
-        For intWait As Integer = 1 To 100
-            If File.Exists(strLog) Then Exit For
-            Threading.Thread.Sleep(50)
-        Next
-        Threading.Thread.Sleep(200)
-        Assert.Equal("-mount 0,/films/a b.iso", Assert.Single(File.ReadAllLines(strLog)))
+        Assert.Equal("-mount 0,/films/a b.iso", Assert.Single(LogLines(strLog)))
     End Sub
 
     <Fact>

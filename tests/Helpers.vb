@@ -84,15 +84,23 @@ Public Module Helpers
     End Function
 
     Public Sub Execute(ByVal strTarget As String, ParamArray aryStatements As String())
-        Dim objConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strTarget & "dvdcollection.mdb")
-        objConnection.Open()
-        For Each strSql As String In aryStatements
-            Dim objCommand As OleDbCommand = objConnection.CreateCommand()
-            objCommand.CommandText = strSql
-            objCommand.ExecuteNonQuery()
-        Next
-        objConnection.Close()
+        Setup.Setup.Execute(strTarget, aryStatements)
     End Sub
+
+    ''' <summary>The full path of a file or folder under stubs/.</summary>
+    Public Function Stub(ByVal strName As String) As String
+        Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs", strName))
+    End Function
+
+    ''' <summary>The lines of a log that a started stand-in writes, once it has written them.</summary>
+    Public Function LogLines(ByVal strLog As String) As String()
+        For intWait As Integer = 1 To 100
+            If File.Exists(strLog) Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
+        Threading.Thread.Sleep(200)
+        Return File.ReadAllLines(strLog)
+    End Function
 
     ''' <summary>
     ''' Runs the action while a timer closes each modal dialog that it opens: a message box gets the

@@ -88,15 +88,10 @@ Public Class InstallerTests
         Dim strLog As String = Path.GetTempFileName()
         File.Delete(strLog)
         Environment.SetEnvironmentVariable("IEXPLORE_LOG", strLog)
-        Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/iexplore")) & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Environment.SetEnvironmentVariable("PATH", Stub("iexplore") & ":" & Environment.GetEnvironmentVariable("PATH"))
         Install()
         Install("/Donation=1")
-        For intWait As Integer = 1 To 100
-            If File.Exists(strLog) Then Exit For
-            Threading.Thread.Sleep(50)
-        Next
-        Threading.Thread.Sleep(200)
-        Assert.StartsWith("https://www.paypal.com/xclick/business=donations%40mydvd.example", Assert.Single(File.ReadAllLines(strLog)))
+        Assert.StartsWith("https://www.paypal.com/xclick/business=donations%40mydvd.example", Assert.Single(LogLines(strLog)))
     End Sub
 
 End Class

@@ -61,10 +61,14 @@ Public Class Setup
         Next
 
         If File.Exists(strTargetDir & "dvdcollection.mdb") Then Return
+        Execute(strTargetDir, File.ReadAllText(Path.Combine(strSourceDir, "dvdcollection.sql")).Split(";"c).Where(Function(s) s.Trim() <> "").ToArray())
+    End Sub
+
+    ''' <summary>Runs the statements on the folder's database, through the Jet stand-in.</summary>
+    Public Shared Sub Execute(ByVal strTargetDir As String, ParamArray aryStatements As String())
         Dim objConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strTargetDir & "dvdcollection.mdb")
         objConnection.Open()
-        For Each strStatement As String In File.ReadAllText(Path.Combine(strSourceDir, "dvdcollection.sql")).Split(";"c)
-            If strStatement.Trim() = "" Then Continue For
+        For Each strStatement As String In aryStatements
             Dim objCommand As OleDbCommand = objConnection.CreateCommand()
             objCommand.CommandText = strStatement
             objCommand.ExecuteNonQuery()
