@@ -110,7 +110,8 @@ Public Class AddMovieTests
             Assert.Equal("Update title", objForm.btnAddTitle.Text)
 
             objForm.txtRating.Text = "9"
-            objForm.txtGenre.Text = "Thriller"
+            ' Found whatever its case, as Jet compares text.
+            objForm.txtGenre.Text = "COMEDY"
             objForm.cmbMPAARating.SelectedItem = "PG-13"
             objForm.rbtOffline.Checked = True
             Click(objForm, "btnAddTitle_Click", strInput:="7")
@@ -121,7 +122,8 @@ Public Class AddMovieTests
             Assert.Equal("9", objForm.txtRating.Text)
             Assert.True(objForm.rbtOffline.Checked)
         End Using
-        Assert.Equal("9|0|7|Thriller|PG-13|2006-05-01 00:00:00|80|110", One(strTarget, "SELECT intRating || '|' || bitOnline || '|' || intOfflineNumber || '|' || tblGenres.nvcName || '|' || tblCertifications.nvcName || '|' || datDVDRelease || '|' || intCoverWidth || '|' || intCoverHeight FROM tblTitles, tblGenres, tblCertifications WHERE tblGenres.intID = intGenre AND tblCertifications.intID = intCertification AND tblTitles.intID = 1"))
+        Assert.Equal("9|0|7|Comedy|PG-13|2006-05-01 00:00:00|80|110", One(strTarget, "SELECT intRating || '|' || bitOnline || '|' || intOfflineNumber || '|' || tblGenres.nvcName || '|' || tblCertifications.nvcName || '|' || datDVDRelease || '|' || intCoverWidth || '|' || intCoverHeight FROM tblTitles, tblGenres, tblCertifications WHERE tblGenres.intID = intGenre AND tblCertifications.intID = intCertification AND tblTitles.intID = 1"))
+        Assert.Equal(2, Column(strTarget, "SELECT intID FROM tblGenres").Count)
     End Sub
 
     <Fact>

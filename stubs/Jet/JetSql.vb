@@ -9,7 +9,7 @@ Friend Module JetSql
     Private ReadOnly rexTrue As New Regex("\b(True|Yes)\b", RegexOptions.IgnoreCase)
     Private ReadOnly rexFalse As New Regex("\b(False|No)\b", RegexOptions.IgnoreCase)
     Private ReadOnly rexCounter As New Regex("\bCOUNTER(\s+CONSTRAINT\s+\w+)?(\s+PRIMARY\s+KEY)?", RegexOptions.IgnoreCase)
-    Private ReadOnly rexMemo As New Regex("\bMEMO\b", RegexOptions.IgnoreCase)
+    Private ReadOnly rexText As New Regex("\b(TEXT(\(\d+\))?|MEMO)(?=[\s,)]|$)", RegexOptions.IgnoreCase)
     Private ReadOnly rexCreate As New Regex("^\s*CREATE\s+TABLE\s+(\w+)", RegexOptions.IgnoreCase)
     Private ReadOnly rexBit As New Regex("(\w+)\s+(BIT|YESNO)\b", RegexOptions.IgnoreCase)
 
@@ -23,7 +23,7 @@ Friend Module JetSql
 
     ''' <summary>
     ''' Rewrites what lies outside string literals: date literals (#2006-05-01#, #5/1/2006#, read the
-    ''' US way as Jet does), True/Yes and False/No as Jet's -1 and 0, COUNTER and MEMO columns, and
+    ''' US way as Jet does), True/Yes and False/No as Jet's -1 and 0, COUNTER, TEXT and MEMO columns, and
     ''' ? parameters as @p0, @p1 ... in their order.
     ''' </summary>
     Public Function Translate(ByVal strSql As String) As String
@@ -42,7 +42,8 @@ Friend Module JetSql
         strCode = rexTrue.Replace(strCode, "-1")
         strCode = rexFalse.Replace(strCode, "0")
         strCode = rexCounter.Replace(strCode, "INTEGER PRIMARY KEY AUTOINCREMENT")
-        strCode = rexMemo.Replace(strCode, "TEXT")
+        ' Jet compares and sorts text without regard to case.
+        strCode = rexText.Replace(strCode, "TEXT COLLATE NOCASE")
         While strCode.Contains("?")
             Dim intMark As Integer = strCode.IndexOf("?"c)
             strCode = strCode.Substring(0, intMark) & "@p" & intParameter & strCode.Substring(intMark + 1)
