@@ -82,7 +82,11 @@ Public Class CollectionTests
     <InlineData("<ParentalControl><MPAA_Enable>true</MPAA_Enable><MPAA_BlockUnrated>true</MPAA_BlockUnrated></ParentalControl>", 3, False)>
     <InlineData("<ParentalControl><MPAA_Enable>true</MPAA_Enable></ParentalControl>", 3, False)>
     Public Sub TitlesAreAllowedAgainstMediaCentersMpaaSettings(ByVal strParental As String, ByVal intTitle As Integer, ByVal bolAllowed As Boolean)
-        Dim objCollection As collection = Seeded()
+        Dim strTarget As String = Install()
+        Seed(strTarget)
+        ' Whatever Media Center's file said at install, parental controls are on here.
+        SetSetting(strTarget, "DisableParentalControls", "false")
+        Dim objCollection As New collection()
         WithEhshell(If(strParental Is Nothing, Nothing, "<eHomeConfig>" & strParental & "</eHomeConfig>"),
                     Sub() Assert.Equal(bolAllowed, objCollection.IsTitleAllowed(intTitle)))
     End Sub
