@@ -48,6 +48,8 @@ Public Class Web
     Private Shared Function Answer(ByVal objUrl As Uri, ByVal objBody As Specialized.NameValueCollection, ByRef strType As String) As Byte()
         Dim strPath As String = Uri.UnescapeDataString(objUrl.AbsolutePath)
         Dim strQuery As String = Uri.UnescapeDataString(objUrl.Query.TrimStart("?"c))
+        ' The number that the query carries: after its "=" (publishedid=N, dvd_id=N), or whole (Title?N).
+        Dim strQueryNumber As String = Number(strQuery.Substring(strQuery.IndexOf("=") + 1))
         Dim strHtml As String = Nothing
         Select Case objUrl.Host
             Case "www.imdb.com"
@@ -58,7 +60,7 @@ Public Class Web
                 ElseIf strPath.StartsWith("/title/tt") Then
                     strHtml = ImdbTitle(Film("imdb", Number(strPath.Substring(9))))
                 ElseIf strPath = "/Title" Then
-                    strHtml = ImdbTitle(Film("imdb", Number(strQuery)))
+                    strHtml = ImdbTitle(Film("imdb", strQueryNumber))
                 ElseIf strPath.StartsWith("/name/nm") Then
                     strHtml = ImdbName(Person(Number(strPath.Substring(8))))
                 ElseIf strPath.StartsWith("/images/nm") Then
@@ -66,14 +68,14 @@ Public Class Web
                     Return Picture(Person(Number(strPath.Substring(10))), 100, 140)
                 End If
             Case "www.videodetective.net"
-                If strPath = "/videoad/adredir.asp" AndAlso Film("trailer", Number(strQuery.Substring(strQuery.IndexOf("=") + 1))) IsNot Nothing Then
-                    strHtml = "<ASX version=""3.0""><ENTRY><REF HREF=""http://www.videodetective.net/trailers/" & Number(strQuery.Substring(strQuery.IndexOf("=") + 1)) & ".wmv"" /></ENTRY></ASX>"
+                If strPath = "/videoad/adredir.asp" AndAlso Film("trailer", strQueryNumber) IsNot Nothing Then
+                    strHtml = "<ASX version=""3.0""><ENTRY><REF HREF=""http://www.videodetective.net/trailers/" & strQueryNumber & ".wmv"" /></ENTRY></ASX>"
                 End If
             Case "www.dvd-venner.dk"
                 If strPath = "/filminfo/find_dvd.asp" Then
                     strHtml = DvdVennerSearch(objBody("search"))
                 ElseIf strPath = "/filminfo/film_fakta.asp" Then
-                    strHtml = DvdVennerFilm(Film("dvdvenner", Number(strQuery.Substring(strQuery.IndexOf("=") + 1))))
+                    strHtml = DvdVennerFilm(Film("dvdvenner", strQueryNumber))
                 End If
             Case "www.amazon.com"
                 If strPath.StartsWith("/exec/obidos/search-handle-form/") Then
