@@ -20,10 +20,16 @@ Public Module Helpers
     ''' later; returns the folder.
     ''' </summary>
     Public Function Install(ParamArray aryParameters As String()) As String
-        Dim strTarget As String = Path.Combine(Path.GetTempPath(), "dvdtests-" & Guid.NewGuid().ToString("N")) & "/"
-        Directory.CreateDirectory(strTarget)
+        Dim strTarget As String = NewFolder()
         InstallInto(strTarget, aryParameters)
         Return strTarget
+    End Function
+
+    ''' <summary>A new empty folder for an install, its path ending with a separator.</summary>
+    Public Function NewFolder() As String
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), "dvdtests-" & Guid.NewGuid().ToString("N")) & "/"
+        Directory.CreateDirectory(strFolder)
+        Return strFolder
     End Function
 
     ''' <summary>Installs into the folder; returns the messages that the installer showed.</summary>

@@ -62,8 +62,7 @@ Public Class InstallerTests
     <InlineData("<ParentalControl><MPAA_Enable>true</MPAA_Enable></ParentalControl>", "true", "The MPAA_MaxAllowed node was not found")>
     <InlineData("<ParentalControl><MPAA_Enable>true</MPAA_Enable><MPAA_MaxAllowed>PG</MPAA_MaxAllowed></ParentalControl>", "true", "The MPAA_MaxAllowed string was invalid (PG)")>
     Public Sub ParentalControlsAreDisabledWithAMessageWhenMediaCenterCannotUseThem(ByVal strParental As String, ByVal strDisabled As String, ByVal strMessage As String)
-        Dim strTarget As String = Path.Combine(Path.GetTempPath(), "dvdtests-" & Guid.NewGuid().ToString("N")) & "/"
-        Directory.CreateDirectory(strTarget)
+        Dim strTarget As String = NewFolder()
         Dim lstMessages As List(Of String) = Nothing
         WithEhshell(If(strParental Is Nothing, Nothing, Ehshell(strParental)), Sub() lstMessages = InstallInto(strTarget))
         Assert.Equal(strDisabled, Setting(strTarget, "DisableParentalControls"))
