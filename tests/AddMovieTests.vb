@@ -67,6 +67,8 @@ Public Class AddMovieTests
             Assert.Equal({"Disc number", "The disc number must be a number."}, Click(objForm, "btnAddTitle_Click", strInput:="three"))
             Assert.Empty(Column(strTarget, "SELECT intID FROM tblTitles"))
             objForm.picCover.Image = New Bitmap(90, 130)
+            ' The folder dialog still holds a folder, as an earlier online add leaves it.
+            objForm.SelectVideoFolder.SelectedPath = strTarget
             Click(objForm, "btnAddTitle_Click", strInput:="3")
             Assert.Null(objForm.picCover.Image)
 
@@ -80,7 +82,7 @@ Public Class AddMovieTests
         Using objCover As Image = Image.FromFile(strCover.Replace("\", "/"))
             Assert.Equal(New Size(90, 130), objCover.Size)
         End Using
-        Assert.Equal({"0|3|90|130|R", "0|4|0|0|PG"}, Column(strTarget, "SELECT bitOnline || '|' || intOfflineNumber || '|' || intCoverWidth || '|' || intCoverHeight || '|' || tblCertifications.nvcName FROM tblTitles, tblCertifications WHERE tblCertifications.intID = intCertification ORDER BY tblTitles.intID").ToArray())
+        Assert.Equal({"0|3||90|130|R", "0|4||0|0|PG"}, Column(strTarget, "SELECT bitOnline || '|' || intOfflineNumber || '|' || nvcFolder || '|' || intCoverWidth || '|' || intCoverHeight || '|' || tblCertifications.nvcName FROM tblTitles, tblCertifications WHERE tblCertifications.intID = intCertification ORDER BY tblTitles.intID").ToArray())
         Assert.Equal({"Sci-Fi", "Comedy"}, Column(strTarget, "SELECT nvcName FROM tblGenres ORDER BY intID").ToArray())
         Assert.Equal({"Ann Director"}, Column(strTarget, "SELECT nvcName FROM tblDirectors").ToArray())
         Assert.Equal(5, Column(strTarget, "SELECT nvcName FROM tblActors").Count)
