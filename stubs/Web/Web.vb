@@ -135,8 +135,9 @@ Public Class Web
     End Function
 
     ''' <summary>
-    ''' A film's page. A cast longer than four is cut after four under "Cast overview, first billed
-    ''' only"; a shorter one stands whole under "Credited cast". Both end with a "(more)" link.
+    ''' A film's page, without the parts that the catalogue leaves empty. A cast longer than four is
+    ''' cut after four under "Cast overview, first billed only"; a shorter one stands whole under
+    ''' "Credited cast". Both end with a "(more)" link.
     ''' </summary>
     Private Shared Function ImdbTitle(ByVal objFilm As XmlElement) As String
         If objFilm Is Nothing Then Return Nothing
@@ -144,7 +145,9 @@ Public Class Web
         Dim aryCast As XmlElement() = objFilm.GetAttribute("cast").Split(" "c).Select(AddressOf Person).ToArray()
         Dim objBody As New StringBuilder
         objBody.Append("<link rel=""canonical"" href=""http://www.imdb.com/title/" & Tt(objFilm) & "/"" />")
-        objBody.Append("<h1 class=""title"">" & HttpUtility.HtmlEncode(objFilm.GetAttribute("title")) & " <span>(<a href=""/Years/" & objFilm.GetAttribute("year") & """>" & objFilm.GetAttribute("year") & "</a>)</span></h1>")
+        If objFilm.GetAttribute("title") <> "" Then
+            objBody.Append("<h1 class=""title"">" & HttpUtility.HtmlEncode(objFilm.GetAttribute("title")) & " <span>(<a href=""/Years/" & objFilm.GetAttribute("year") & """>" & objFilm.GetAttribute("year") & "</a>)</span></h1>")
+        End If
         objBody.Append("<div><b>User Rating:</b> <b>" & objFilm.GetAttribute("rating") & "/10</b></div>")
         objBody.Append("<div><b>Directed by</b><br><a href=""/name/" & Nm(objDirector) & "/"">" & HttpUtility.HtmlEncode(objDirector.GetAttribute("name")) & "</a><br></div>")
         objBody.Append("<div><b>Genre:</b> <a href=""/Sections/Genres/" & objFilm.GetAttribute("genre") & "/"">" & objFilm.GetAttribute("genre") & "</a></div>")
@@ -157,11 +160,13 @@ Public Class Web
         If objFilm.GetAttribute("mpaa") <> "" Then
             objBody.Append("<div><b>Certification:</b> <a href=""/List?certificates=USA:" & objFilm.GetAttribute("mpaa") & "&&heading=14;USA;" & objFilm.GetAttribute("mpaa") & """>USA:" & objFilm.GetAttribute("mpaa") & "</a></div>")
         End If
-        objBody.Append("<table class=""cast""><tr><td colspan=""2"">" & If(aryCast.Length > 4, "Cast overview, first billed only:", "Credited cast:") & "</td></tr>")
-        For Each objActor As XmlElement In aryCast.Take(4)
-            objBody.Append("<tr><td><a href=""/name/" & Nm(objActor) & "/"">" & HttpUtility.HtmlEncode(objActor.GetAttribute("name")) & "</a></td></tr>")
-        Next
-        objBody.Append("<tr><td><a href=""fullcredits#cast"">(more)</a></td></tr></table>")
+        If objFilm.GetAttribute("cast") <> "" Then
+            objBody.Append("<table class=""cast""><tr><td colspan=""2"">" & If(aryCast.Length > 4, "Cast overview, first billed only:", "Credited cast:") & "</td></tr>")
+            For Each objActor As XmlElement In aryCast.Take(4)
+                objBody.Append("<tr><td><a href=""/name/" & Nm(objActor) & "/"">" & HttpUtility.HtmlEncode(objActor.GetAttribute("name")) & "</a></td></tr>")
+            Next
+            objBody.Append("<tr><td><a href=""fullcredits#cast"">(more)</a></td></tr></table>")
+        End If
         Return Html(objFilm.GetAttribute("title"), objBody.ToString())
     End Function
 
@@ -173,7 +178,7 @@ Public Class Web
 
     Private Shared Function ImdbName(ByVal objPerson As XmlElement) As String
         If objPerson Is Nothing Then Return Nothing
-        Return Html(objPerson.GetAttribute("name"), "<h1>" & HttpUtility.HtmlEncode(objPerson.GetAttribute("name")) & "</h1><a name=""headshot"" href=""photogallery""><img src=""http://www.imdb.com/images/" & Nm(objPerson) & ".jpg"" height=""140"" width=""100""></a>")
+        Return Html(objPerson.GetAttribute("name"), "<h1>" & HttpUtility.HtmlEncode(objPerson.GetAttribute("name")) & "</h1>" & If(objPerson.GetAttribute("picture") = "none", "", "<a name=""headshot"" href=""photogallery""><img src=""http://www.imdb.com/images/" & Nm(objPerson) & ".jpg"" height=""140"" width=""100""></a>"))
     End Function
 
     Private Shared Function DvdVennerSearch(ByVal strSearch As String) As String
@@ -185,13 +190,14 @@ Public Class Web
     End Function
 
     ''' <summary>
-    ''' A film's page: its fields in label and value cells, the rating as a picture of half stars
-    ''' out of five, the IMDb link under "Mere info", and the description with its extras after it.
+    ''' A film's page under a heading cell: its fields in label and value cells, the rating as a
+    ''' picture of half stars out of five, the IMDb link under "Mere info", and the description with
+    ''' its extras after it.
     ''' </summary>
     Private Shared Function DvdVennerFilm(ByVal objFilm As XmlElement) As String
         If objFilm Is Nothing Then Return Nothing
         Dim strStars As String = (Math.Round(Double.Parse(objFilm.GetAttribute("rating"), System.Globalization.CultureInfo.InvariantCulture)) / 2).ToString(System.Globalization.CultureInfo.InvariantCulture)
-        Dim objBody As New StringBuilder("<table>")
+        Dim objBody As New StringBuilder("<table><tr><td style=""border-bottom: 1 dotted #91ACC6"" class=""overskrift"">Filmfakta</td></tr>")
         objBody.Append("<tr><td>Dansk titel:</td><td><b>" & HttpUtility.HtmlEncode(objFilm.GetAttribute("danish")) & "</b></td></tr>")
         objBody.Append("<tr><td>Engelsk titel:</td><td><p class=""tx"">" & HttpUtility.HtmlEncode(objFilm.GetAttribute("original")) & "</td></tr>")
         objBody.Append("<tr><td>Produceret:</td><td><p class=""tx"">" & objFilm.GetAttribute("year") & "<font size=""1""> (USA)</font></td></tr>")
@@ -216,9 +222,9 @@ Public Class Web
         Return Html(objFilm.GetAttribute("title"), "<table border=0 align=left><tr><td valign=top align=center><a href=""http://www.amazon.com/images/" & objFilm.GetAttribute("amazon") & ".jpg""><img src=""http://www.amazon.com/images/" & objFilm.GetAttribute("amazon") & ".jpg"" width=100></a><br>see larger picture</td></tr></table><h1>" & HttpUtility.HtmlEncode(objFilm.GetAttribute("title")) & "</h1>")
     End Function
 
-    ''' <summary>A JPEG of the film's title or the person's name on a plain ground.</summary>
+    ''' <summary>A JPEG of the film's title or the person's name on a plain ground, or none.</summary>
     Private Shared Function Picture(ByVal objRecord As XmlElement, ByVal intWidth As Integer, ByVal intHeight As Integer) As Byte()
-        If objRecord Is Nothing Then Return Nothing
+        If objRecord Is Nothing OrElse objRecord.GetAttribute("picture") = "none" Then Return Nothing
         Dim strName As String = If(objRecord.HasAttribute("title"), objRecord.GetAttribute("title"), objRecord.GetAttribute("name"))
         Using objImage As New Bitmap(intWidth, intHeight), objGraphics As Graphics = Graphics.FromImage(objImage), objStream As New IO.MemoryStream
             Dim intHue As Integer = strName.Sum(Function(c) AscW(c)) Mod 200
