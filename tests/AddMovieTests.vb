@@ -6,7 +6,7 @@ Public Class AddMovieTests
 
     <Fact>
     Public Sub WindowStartsOnAFreshInstall()
-        Install()
+        Dim strTarget As String = Install()
         Using objForm As New AddMovie()
             Assert.Empty(Answering(Sub() objForm.Show()))
             Assert.Equal("Local title:", objForm.lblLocalTitle.Text)
@@ -14,6 +14,12 @@ Public Class AddMovieTests
             Assert.Empty(objForm.cmbMovies.Items)
             Assert.Equal({"Unrated", "G", "PG", "PG-13", "R", "NC-17"}, objForm.cmbMPAARating.Items.Cast(Of String)().ToArray())
             Assert.Equal({"Danish", "English"}, objForm.cmbLanguage.Items.Cast(Of String)().ToArray())
+        End Using
+        ' Without its config the window starts with placeholders for its texts.
+        File.Delete(strTarget & "dvdcollection.exe.config")
+        Using objForm As New AddMovie()
+            Assert.Empty(Answering(Sub() objForm.Show()))
+            Assert.Equal("Localization failed: 10006", objForm.lblLocalTitle.Text)
         End Using
     End Sub
 

@@ -122,6 +122,8 @@ Public Class CollectionTests
         Assert.Equal("Localization failed: 99999", objCollection.LocalizationString(99999))
         SetSetting(strTarget, "Language", "xx")
         Assert.Equal("Localization failed: 10127", New collection().LocalizationString(10127))
+        File.Delete(strTarget & "dvdcollection.exe.config")
+        Assert.Equal("Localization failed: 10127", New collection().LocalizationString(10127))
     End Sub
 
     <Fact>

@@ -47,8 +47,9 @@ Partial Public Class AddMovie
 
     Dim strLanguage As String
 
-    strLanguage = LocalizationLanguage()
     Try
+      ' A missing or malformed config falls back like a missing language file.
+      strLanguage = LocalizationLanguage()
       xmlLocalization = New XmlDocument()
       xmlLocalization.Load(GetInstallPath() & "Localization\localization_" & strLanguage & ".xml")
     Catch exc As Exception

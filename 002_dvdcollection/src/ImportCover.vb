@@ -83,9 +83,8 @@ Public Class ImportCover
 
     Private Sub InitializeLocalization()
 
-        Dim strSelectedLanguage As String = LocalizationLanguage()
-
         Try
+            Dim strSelectedLanguage As String = LocalizationLanguage()
             xmlLocalization = New XmlDocument
             xmlLocalization.Load(GetInstallPath() & "Localization\localization_" & strSelectedLanguage & ".xml")
         Catch objException As Exception
@@ -111,7 +110,7 @@ Public Class ImportCover
 
     ''' <summary>
     ''' Uses the Language key from the config file, or "en" when the key or value is absent. A
-    ''' missing config file throws, because this is called outside the Try.
+    ''' missing config file throws to the Try in InitializeLocalization.
     ''' </summary>
     Private Function LocalizationLanguage()
 

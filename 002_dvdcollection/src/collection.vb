@@ -73,11 +73,9 @@ Public Class collection
         End If
     End Function
     Private Sub InitializeLocalization()
-        ' The language is read outside the Try, so a missing or malformed dvdcollection.exe.config
-        ' throws to the caller instead of falling back.
-        Dim strLanguage As String = LocalizationLanguage()
-
         Try
+            ' A missing or malformed dvdcollection.exe.config falls back like a missing file.
+            Dim strLanguage As String = LocalizationLanguage()
             xmlLocalization = New XmlDocument
             ' For example, Language 'de' loads Localization\localization_de.xml under the install
             ' path. Without a Language setting, 'en' is used.
