@@ -141,10 +141,15 @@ Public Class CollectionTests
         Assert.Equal(strTarget & "Alpha/Film.MPG", objCollection.GetFirstCompatibleVideo(1))
         Assert.Equal("", objCollection.GetFirstCompatibleVideo(2))
         Assert.Equal("-2|The folder " & strTarget & "Gone was not found.", objCollection.GetFirstCompatibleVideo(3))
+        Execute(strTarget, "UPDATE tblTitles SET nvcFolder = NULL WHERE intId = 2")
+        Assert.Equal("", objCollection.GetFirstCompatibleVideo(2))
 
         Assert.StartsWith("Daemon Tools was not found", objCollection.MountISOFile("/films/a.iso"))
         Dim strLog As String = strTarget & "daemon.log"
         Environment.SetEnvironmentVariable("DAEMON_LOG", strLog)
+        ' A file that cannot be started.
+        SetSetting(strTarget, "D-Tools", strTarget & "dvdcollection.mcl")
+        Assert.StartsWith("Could not start Daemon Tools", objCollection.MountISOFile("/films/a.iso"))
         SetSetting(strTarget, "D-Tools", Stub("daemon/daemon"))
         Assert.Equal("", objCollection.MountISOFile("/films/a ""b"".iso"))
         Assert.Equal("-mount 0,/films/a b.iso", Assert.Single(LogLines(strLog)))

@@ -115,115 +115,120 @@ Public Class collection
             Dim oleConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "dvdcollection.mdb;")
             oleConnection.Open()
 
-            cmd = oleConnection.CreateCommand
-            cmd.CommandText = "SELECT tblCertifications.nvcName FROM tblCertifications, tblTitles WHERE tblTitles.intCertification = tblCertifications.intId AND tblTitles.intId = " & intTitle & ";"
-            odrCertificationreader = cmd.ExecuteReader
+            ' Closing the connection on every way out also closes the reader.
+            Try
+                cmd = oleConnection.CreateCommand
+                cmd.CommandText = "SELECT tblCertifications.nvcName FROM tblCertifications, tblTitles WHERE tblTitles.intCertification = tblCertifications.intId AND tblTitles.intId = " & intTitle & ";"
+                odrCertificationreader = cmd.ExecuteReader
 
-            If odrCertificationreader.Read() Then
-                If System.IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Microsoft\eHome\ehshell.config") Then
-                    Try
-                        Dim xmlFile As New XmlDocument
-                        xmlFile.Load(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Microsoft\eHome\ehshell.config")
+                If odrCertificationreader.Read() Then
+                    If System.IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Microsoft\eHome\ehshell.config") Then
+                        Try
+                            Dim xmlFile As New XmlDocument
+                            xmlFile.Load(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Microsoft\eHome\ehshell.config")
 
-                        Dim ParentalControllNode As XmlNode = xmlFile.SelectSingleNode("/eHomeConfig/ParentalControl")
-                        If ParentalControllNode IsNot Nothing Then
-                            ' The XPath starts with //, so it searches the whole document, not
-                            ' only the ParentalControl element. The same holds for
-                            ' MPAA_MaxAllowed, MPAA_BlockUnrated and PIN.
-                            Dim EnabledNode As XmlNode = ParentalControllNode.SelectSingleNode("//MPAA_Enable")
-                            If EnabledNode IsNot Nothing Then
-                                ' Only the exact text 'false' turns rating checks off; any other
-                                ' value keeps them on.
-                                If EnabledNode.InnerText <> "false" Then
-                                    '-------------------------------------------------------------------------
+                            Dim ParentalControllNode As XmlNode = xmlFile.SelectSingleNode("/eHomeConfig/ParentalControl")
+                            If ParentalControllNode IsNot Nothing Then
+                                ' The XPath starts with //, so it searches the whole document, not
+                                ' only the ParentalControl element. The same holds for
+                                ' MPAA_MaxAllowed, MPAA_BlockUnrated and PIN.
+                                Dim EnabledNode As XmlNode = ParentalControllNode.SelectSingleNode("//MPAA_Enable")
+                                If EnabledNode IsNot Nothing Then
+                                    ' Only the exact text 'false' turns rating checks off; any other
+                                    ' value keeps them on.
+                                    If EnabledNode.InnerText <> "false" Then
+                                        '-------------------------------------------------------------------------
 
-                                    Dim strMovieRating As String = "Unrated"
+                                        Dim strMovieRating As String = "Unrated"
 
-                                    If Not odrCertificationreader.IsDBNull(0) Then
-                                        strMovieRating = odrCertificationreader.GetString(0)
-                                    Else
-                                        strMovieRating = ""
-                                    End If
-
-                                    ' A NULL certification becomes ''. That is neither 'unrated'
-                                    ' nor in MovieMappingList, so the title is denied below.
-                                    If LCase(strMovieRating) <> "unrated" Then
-                                        Dim EHomeMaxMappingList As String() = {"Default", "MPAA_G", "MPAA_PG", "MPAA_PG_13", "MPAA_R", "MPAA_NC_17", "MPAA_X"}
-
-                                        Dim MaxMappingNode As XmlNode = ParentalControllNode.SelectSingleNode("//MPAA_MaxAllowed")
-                                        If MaxMappingNode IsNot Nothing Then
-
-                                            'IMPORTANT: This makes "Allowed" decisions. 0 is the least value. 
-                                            Dim MovieMappingList As String() = {"Default", "G", "PG", "PG-13", "R", "NC-17", "X"}
-
-                                            ' The two lists must stay aligned index by index: a
-                                            ' title is allowed when the max setting's index is at
-                                            ' least the rating's index. MPAA_MaxAllowed =
-                                            ' MPAA_PG_13 gives 3, so PG (2) is allowed and R (4)
-                                            ' is denied. Array.IndexOf is case-sensitive, so
-                                            ' 'pg-13' or an unknown setting is denied.
-                                            Dim intEHomeMaxIndex As Integer = Array.IndexOf(EHomeMaxMappingList, MaxMappingNode.InnerText)
-
-                                            If intEHomeMaxIndex > -1 Then
-
-                                                'Allowed if Array.IndexOf(MovieMappingList, strMovieRating) <=> Array.IndexOf(EHomeMaxMappingList, MaxMappingNode.InnerText) relationship is VALID
-                                                Dim intMovieMappingIndex As Integer = Array.IndexOf(MovieMappingList, strMovieRating)
-
-                                                If intMovieMappingIndex > -1 Then
-
-                                                    If intEHomeMaxIndex >= intMovieMappingIndex Then
-                                                        'Allowed True
-                                                        Return True
-                                                    Else
-                                                        Return False
-                                                    End If
-                                                Else
-                                                    Return False ''something MOVIE VALUE mismatch / not found str is not right
-                                                End If
-                                            Else
-                                                Return False 'something EHOME VALUE mismatch / not found str is not right
-                                            End If
+                                        If Not odrCertificationreader.IsDBNull(0) Then
+                                            strMovieRating = odrCertificationreader.GetString(0)
                                         Else
-                                            Return False
+                                            strMovieRating = ""
                                         End If
 
-                                    Else
-                                        'EMOVIE RATING IS UNRATED
+                                        ' A NULL certification becomes ''. That is neither 'unrated'
+                                        ' nor in MovieMappingList, so the title is denied below.
+                                        If LCase(strMovieRating) <> "unrated" Then
+                                            Dim EHomeMaxMappingList As String() = {"Default", "MPAA_G", "MPAA_PG", "MPAA_PG_13", "MPAA_R", "MPAA_NC_17", "MPAA_X"}
 
-                                        Dim UnRatdNode As XmlNode = xmlFile.SelectSingleNode("//MPAA_BlockUnrated")
-                                        ' Unrated titles are shown only when MPAA_BlockUnrated
-                                        ' exists and is exactly 'false'.
-                                        If UnRatdNode IsNot Nothing Then
-                                            If UnRatdNode.InnerText = "false" Then
-                                                Return True
+                                            Dim MaxMappingNode As XmlNode = ParentalControllNode.SelectSingleNode("//MPAA_MaxAllowed")
+                                            If MaxMappingNode IsNot Nothing Then
+
+                                                'IMPORTANT: This makes "Allowed" decisions. 0 is the least value. 
+                                                Dim MovieMappingList As String() = {"Default", "G", "PG", "PG-13", "R", "NC-17", "X"}
+
+                                                ' The two lists must stay aligned index by index: a
+                                                ' title is allowed when the max setting's index is at
+                                                ' least the rating's index. MPAA_MaxAllowed =
+                                                ' MPAA_PG_13 gives 3, so PG (2) is allowed and R (4)
+                                                ' is denied. Array.IndexOf is case-sensitive, so
+                                                ' 'pg-13' or an unknown setting is denied.
+                                                Dim intEHomeMaxIndex As Integer = Array.IndexOf(EHomeMaxMappingList, MaxMappingNode.InnerText)
+
+                                                If intEHomeMaxIndex > -1 Then
+
+                                                    'Allowed if Array.IndexOf(MovieMappingList, strMovieRating) <=> Array.IndexOf(EHomeMaxMappingList, MaxMappingNode.InnerText) relationship is VALID
+                                                    Dim intMovieMappingIndex As Integer = Array.IndexOf(MovieMappingList, strMovieRating)
+
+                                                    If intMovieMappingIndex > -1 Then
+
+                                                        If intEHomeMaxIndex >= intMovieMappingIndex Then
+                                                            'Allowed True
+                                                            Return True
+                                                        Else
+                                                            Return False
+                                                        End If
+                                                    Else
+                                                        Return False ''something MOVIE VALUE mismatch / not found str is not right
+                                                    End If
+                                                Else
+                                                    Return False 'something EHOME VALUE mismatch / not found str is not right
+                                                End If
                                             Else
                                                 Return False
                                             End If
+
                                         Else
-                                            Return False
+                                            'EMOVIE RATING IS UNRATED
+
+                                            Dim UnRatdNode As XmlNode = xmlFile.SelectSingleNode("//MPAA_BlockUnrated")
+                                            ' Unrated titles are shown only when MPAA_BlockUnrated
+                                            ' exists and is exactly 'false'.
+                                            If UnRatdNode IsNot Nothing Then
+                                                If UnRatdNode.InnerText = "false" Then
+                                                    Return True
+                                                Else
+                                                    Return False
+                                                End If
+                                            Else
+                                                Return False
+                                            End If
+
                                         End If
 
+                                        '-------------------------------------------------------------------------
+                                    Else
+                                        Return True
                                     End If
-
-                                    '-------------------------------------------------------------------------
                                 Else
-                                    Return True
+                                    Return False
                                 End If
                             Else
-                                Return False
+                                Return True
                             End If
-                        Else
-                            Return True
-                        End If
-                    Catch ex As Exception
+                        Catch ex As Exception
+                            Return False
+                        End Try
+                    Else
                         Return False
-                    End Try
+                    End If
                 Else
                     Return False
                 End If
-            Else
-                Return False
-            End If
+            Finally
+                oleConnection.Close()
+            End Try
 
         Else
             Return True
@@ -459,7 +464,8 @@ Public Class collection
         Dim oleCommand As OleDbCommand = oleConnection.CreateCommand
         oleCommand.Connection = oleConnection
         oleCommand.CommandText = "SELECT nvcFolder FROM tblTitles WHERE intId = " & intTitle
-        strFolder = oleCommand.ExecuteScalar
+        Dim objFolder As Object = oleCommand.ExecuteScalar
+        If Not IsDBNull(objFolder) Then strFolder = objFolder
 
         oleConnection.Close()
 
@@ -502,8 +508,8 @@ Public Class collection
 
 #Region "D-tools"
     ''' <summary>
-    ''' Returns '' once the mount thread has started, not once the image is mounted. Errors from
-    ''' Process.Start occur on that thread and never reach this Try.
+    ''' Returns '' once Daemon Tools has been started, not once the image is mounted. An error from
+    ''' Process.Start on the mount thread is handed back to this Try.
     ''' </summary>
     Public Function MountISOFile(ByVal strFilename As String) As String
 
@@ -525,12 +531,16 @@ Public Class collection
 
     Private Shared strDaemonPath As String = "c:\program files\d-tools\daemon.exe"
     Private Shared strDaemonMountFile As String = Nothing
+    Private Shared excDaemonStart As Exception = Nothing
     Private Sub MountDaemon()
         Dim objDaemonThread As New Thread(AddressOf MountDaemonThread)
 
         objDaemonThread.Name = "LaunchDaemon " & strDaemonMountFile
 
+        excDaemonStart = Nothing
         objDaemonThread.Start()
+        objDaemonThread.Join()
+        If excDaemonStart IsNot Nothing Then Throw excDaemonStart
     End Sub
     ''' <summary>
     ''' The thread reads the Shared fields when it runs. A second MountISOFile call before it starts
@@ -549,7 +559,7 @@ Public Class collection
             Process.Start(ps)
         Catch ex As Exception
             'when something goes wrong...
-            Throw New Exception("Could not start Daemon Tools", ex)
+            excDaemonStart = New Exception("Could not start Daemon Tools", ex)
         End Try
     End Sub
 #End Region
