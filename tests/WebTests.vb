@@ -45,6 +45,23 @@ Public Class WebTests
             Assert.Equal("Al Star, Bea Lead, Cy Support, Dee Extra", Actors(objForm))
             Assert.Equal("http://www.imdb.com/name/nm0000022", Field(Of Collections.ArrayList)(objForm, "aryActorUrls")(1))
             Assert.Equal("http://www.imdb.com/name/nm0000011", Field(Of String)(objForm, "strDirectorUrl"))
+            ' A rating cause that ends with the rating.
+            Assert.Empty(Answering(Sub() objForm.lstResults.SelectedIndex = 1))
+            Assert.Equal("PG-13", objForm.cmbMPAARating.SelectedItem)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub APageWithoutTitleYearOrCastSaysWhatIsMissingAndLoadsTheRest()
+        Install()
+        Using objForm As AddMovie = Opened()
+            Assert.Equal({"The title could not be read.", "The production year could not be read."}, Search(objForm, "reel").Distinct())
+            Assert.Equal("", Assert.Single(objForm.lstResults.Items))
+            Assert.Equal("", objForm.txtLocalTitle.Text)
+            Assert.Equal("0", objForm.txtProductionYear.Text)
+            Assert.Equal("A reel of film turns up with no titles on it.", objForm.txtDescription.Text)
+            Assert.Equal("Dot Unseen", objForm.txtDirector.Text)
+            Assert.Empty(objForm.lstActors.Items)
         End Using
     End Sub
 
@@ -88,7 +105,7 @@ Public Class WebTests
             Assert.Equal("2006-05-01", objForm.txtDVDRelease.Text)
             Assert.Equal("Sci-Fi", objForm.txtGenre.Text)
             Assert.Equal("8", objForm.txtRating.Text)
-            Assert.Equal("http://www.imdb.com/title/tt101", objForm.txtUrl.Text)
+            Assert.Equal("http://www.imdb.com/title/tt0000101", objForm.txtUrl.Text)
             Assert.Equal("http://www.videodetective.net/trailers/9101.wmv", objForm.txtTrailerUrl.Text)
             Assert.Equal("117", objForm.txtRuntime.Text)
             Assert.StartsWith("A crew wakes up on a station that should be empty.", objForm.txtDescription.Text)
@@ -141,16 +158,17 @@ Public Class WebTests
             "CREATE TABLE tblTitles (intID COUNTER CONSTRAINT PrimaryKey PRIMARY KEY, nvcLocalTitle TEXT(255), nvcUrl TEXT(255), bitOnline BIT)",
             "INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, bitOnline) VALUES ('Space Station', 'http://www.imdb.com/title/tt0000101', False)",
             "INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, bitOnline) VALUES ('Harbour Lights', 'http://www.imdb.com/Title?0000104', False)",
-            "INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, bitOnline) VALUES ('Home', '', False)")
+            "INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, bitOnline) VALUES ('Home', '', False)",
+            "INSERT INTO tblTitles (nvcLocalTitle, nvcUrl, bitOnline) VALUES ('Space Cowboys Return', 'http://www.imdb.com/title/tt0000102', False)")
         Dim objForm As New AddMovie()
         Dim lstMessages As List(Of String) = Answering(Sub() objForm.Show())
         objForm.Dispose()
         Assert.Equal({"The database is of an older version and will now be upgraded. This may take a while.", "The trailers of the database are upgraded.",
                       "The MPAA ratings of the titles will now be fetched. This may take a while.", "The database is upgraded."}, lstMessages)
         Assert.Equal(4, CInt(Column(strTarget, "SELECT intVersion FROM tblDatabase").Single()))
-        Assert.Equal({"http://www.videodetective.net/trailers/9101.wmv", "http://www.videodetective.net/trailers/9104.wmv", Nothing},
+        Assert.Equal({"http://www.videodetective.net/trailers/9101.wmv", "http://www.videodetective.net/trailers/9104.wmv", Nothing, "http://www.videodetective.net/trailers/9102.wmv"},
                      Column(strTarget, "SELECT nvcTrailerUrl FROM tblTitles ORDER BY intID").Select(Function(v) If(TypeOf v Is DBNull, Nothing, v)).ToArray())
-        Assert.Equal({"R", "PG", "Unrated"}, Column(strTarget, "SELECT tblCertifications.nvcName FROM tblTitles, tblCertifications WHERE tblCertifications.intID = tblTitles.intCertification ORDER BY tblTitles.intID").ToArray())
+        Assert.Equal({"R", "PG", "Unrated", "PG-13"}, Column(strTarget, "SELECT tblCertifications.nvcName FROM tblTitles, tblCertifications WHERE tblCertifications.intID = tblTitles.intCertification ORDER BY tblTitles.intID").ToArray())
         Assert.Equal("Rated R for sci-fi violence and language", Column(strTarget, "SELECT nvcCertificationCause FROM tblTitles WHERE intID = 1").Single())
     End Sub
 

@@ -188,11 +188,11 @@ Partial Public Class AddMovie
           strImdbId = Trim(Mid(strResponse, intIdPos, intIdEnd - intIdPos))
 
           ' Offset 14 is the length of class="title">, so the title starts just after that tag's
-          ' closing bracket.
+          ' closing bracket. Without that element the name stays empty.
           intIdPos = InStr(strResponse, "class=""title"">") + 14
           intIdEnd = InStr(intIdPos, strResponse, "<")
-          Dim strMovieTitle As String
-          strMovieTitle = Trim(Mid(strResponse, intIdPos, intIdEnd - intIdPos))
+          Dim strMovieTitle As String = ""
+          If intIdPos > 14 Then strMovieTitle = Trim(Mid(strResponse, intIdPos, intIdEnd - intIdPos))
 
           aryMovieIds.Add(strImdbId)
           lstResults.Items.Add(strMovieTitle)

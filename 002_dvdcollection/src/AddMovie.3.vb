@@ -71,10 +71,11 @@ Partial Public Class AddMovie
 
 					Dim strTrailerUrl As String
 
-					' 14 is the length of the marker class="title">, so the start lands on the
-					' first character of the title.
-					posStringstart = InStr(responseData, "class=""title"">", CompareMethod.Binary) + 14
+					' 14 is the length of the marker class="title">, so the start moves on to the
+					' first character of the title once the marker is found.
+					posStringstart = InStr(responseData, "class=""title"">", CompareMethod.Binary)
 					If posStringstart > 0 Then
+						posStringstart = posStringstart + 14
 						posStringend = InStr(posStringstart, responseData, "<", CompareMethod.Binary)
 					Else
 						posStringend = 0
@@ -91,8 +92,9 @@ Partial Public Class AddMovie
 					' one.
 					strOriginaltitle = strLocaltitle
 
-					posStringstart = InStr(InStr(responseData, "/Years/", CompareMethod.Binary), responseData, ">", CompareMethod.Binary) + 1
+					posStringstart = InStr(responseData, "/Years/", CompareMethod.Binary)
 					If posStringstart > 0 Then
+						posStringstart = InStr(posStringstart, responseData, ">", CompareMethod.Binary) + 1
 						posStringend = InStr(posStringstart, responseData, "<", CompareMethod.Binary)
 					Else
 						posStringend = 0
@@ -244,7 +246,7 @@ Partial Public Class AddMovie
 							posStringend = 0
 						End If
 
-						If posStringstart > 0 Then
+						If posStringstart > 0 AndAlso posStringend > 0 Then
 							strMPAARatingCause = Mid(responseData, posStringstart, posStringend - posStringstart)
 							If strMPAARatingCause <> "" Then
 								' +6 skips "Rated" and the following space, so the rating is the
@@ -252,6 +254,8 @@ Partial Public Class AddMovie
 								posStringstart = InStr(strMPAARatingCause, "Rated", CompareMethod.Binary) + 6
 								If posStringstart > 0 Then
 									posStringend = InStr(posStringstart, strMPAARatingCause, " ", CompareMethod.Binary)
+									' A cause that ends with the rating has no space after it.
+									If posStringend = 0 Then posStringend = Len(strMPAARatingCause) + 1
 								Else
 									posStringend = 0
 								End If
@@ -361,9 +365,10 @@ Partial Public Class AddMovie
 						If posStringstart > 0 Then
 							strDirector = Mid(responseData, posStringstart, posStringend - posStringstart)
 
-							' +9 skips <a href=" and the opening quote; ending two before ">"
-							' keeps the closing quote and the character before it out of the URL.
-							posStringstart = InStr(InStr(responseData, "Directed by", CompareMethod.Binary), responseData, "<a href=", CompareMethod.Binary) + 9
+							' The same name link: +9 skips <a href=" and the opening quote; ending two
+							' before ">" keeps the closing quote and the character before it out of
+							' the URL.
+							posStringstart = InStr(InStr(responseData, "Directed by", CompareMethod.Binary), responseData, "<a href=""/name", CompareMethod.Binary) + 9
 
 							If posStringstart > 0 Then
 								posStringend = InStr(posStringstart, responseData, ">", CompareMethod.Binary) - 2
@@ -400,8 +405,9 @@ Partial Public Class AddMovie
 						cast = InStr(LCase(responseData), "cast:", CompareMethod.Binary)
 					End If
 
-					' Stops at the "(more)" link or after 100 links, whichever comes first.
-					Do Until blnFinished Or x = 100
+					' Stops at the "(more)" link or after 100 links, whichever comes first. A page
+					' without a cast heading has no actors.
+					Do Until blnFinished Or x = 100 Or cast = 0
 
 						posStringstart = InStr(InStr(cast, responseData, "<a href=", CompareMethod.Binary) + 1, responseData, ">", CompareMethod.Binary) + 1
 						If posStringstart > 0 Then

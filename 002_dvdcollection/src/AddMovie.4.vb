@@ -116,10 +116,11 @@ Partial Public Class AddMovie
                     intPos = InStr(inttemp, strHtml, "</td>")
                     strMoreInfo = Mid(strHtml, inttemp, intPos - inttemp)
                     If InStr(strMoreInfo, "http://") > 0 Then
-                        ' +9 skips `<a href="`, and the address runs to the next quote.
-                        inttemp = InStr(strMoreInfo, "<a href") + 9
-                        intPos = InStr(inttemp, strMoreInfo, """")
-                        strMoreInfo = Mid(strMoreInfo, inttemp, intPos - inttemp)
+                        ' +9 skips `<a href="`, and the address runs to the next quote. inttemp
+                        ' keeps its place in the page for the description below.
+                        Dim intLinkStart As Integer = InStr(strMoreInfo, "<a href") + 9
+                        intPos = InStr(intLinkStart, strMoreInfo, """")
+                        strMoreInfo = Mid(strMoreInfo, intLinkStart, intPos - intLinkStart)
                     Else
                         strMoreInfo = ""
                     End If
@@ -223,11 +224,11 @@ Partial Public Class AddMovie
 
                             Dim intIMDBId As Integer
 
-                            ' The numeric id after "?" rebuilds the title address. A non-numeric
-                            ' id throws and aborts the parse.
+                            ' The numeric id after "?" rebuilds the title address with its seven
+                            ' digits. A non-numeric id throws and aborts the parse.
                             If InStr(strMoreInfo, "?") > 0 Then
                                 intIMDBId = CInt(Mid(strMoreInfo, InStr(strMoreInfo, "?") + 1))
-                                strMoreInfo = "http://www.imdb.com/title/tt" & intIMDBId
+                                strMoreInfo = "http://www.imdb.com/title/tt" & intIMDBId.ToString("0000000")
                             End If
 
                             Dim strVideoDetectiveHtml As String

@@ -106,7 +106,7 @@ Partial Public Class AddMovie
 					If InStr(strUrlIMDB, "?") > 0 Then
 						Dim intMovieID As Integer
 						intMovieID = CInt(Mid(strUrlIMDB, InStr(strUrlIMDB, "?") + 1))
-						strUrlIMDB = "http://www.imdb.com/title/tt" & CStr(intMovieID)
+						strUrlIMDB = "http://www.imdb.com/title/tt" & intMovieID.ToString("0000000")
 					End If
 					
 					Dim strTrailerVD As String
@@ -231,10 +231,11 @@ Partial Public Class AddMovie
 								Dim intPosStart, intPosEnd As Integer
 								intPosStart = InStr(InStr(strRawData, "/mpaa"), strRawData, "</b>") + 5
 								intPosEnd = InStr(intPosStart, strRawData, "<br>")
-								strCertificationCause = Mid(strRawData, intPosStart, intPosEnd - intPosStart)
+								If intPosEnd > 0 Then strCertificationCause = Mid(strRawData, intPosStart, intPosEnd - intPosStart)
 								If strCertificationCause <> "" Then
 									intPosStart = InStr(strCertificationCause, "Rated") + 6
 									intPosEnd = InStr(intPosStart, strCertificationCause, " ")
+									If intPosEnd = 0 Then intPosEnd = Len(strCertificationCause) + 1
 									strCertification = Mid(strCertificationCause, intPosStart, intPosEnd - intPosStart)
 								End If
 							End If
