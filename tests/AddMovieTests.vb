@@ -135,6 +135,27 @@ Public Class AddMovieTests
     End Sub
 
     <Fact>
+    Public Sub UpdateKeepsADanishReleaseDateAndTakesANewDirectorWithoutAPhoto()
+        Dim strTarget As String = Install()
+        Seed(strTarget)
+        Dim objCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("da-DK")
+        Try
+            Using objForm As AddMovie = WebTests.Opened()
+                ' The director of the film last loaded, typed in while editing another title.
+                WebTests.Search(objForm, "reel")
+                objForm.cmbMovies.SelectedIndex = 0
+                Assert.Equal("01-05-2006", objForm.txtDVDRelease.Text)
+                objForm.txtDirector.Text = "Dot Unseen"
+                Assert.Empty(Click(objForm, "btnAddTitle_Click"))
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = objCulture
+        End Try
+        Assert.Equal("2006-05-01 00:00:00|Dot Unseen|http://www.imdb.com/name/nm0000014", One(strTarget, "SELECT datDVDRelease || '|' || tblDirectors.nvcName || '|' || tblDirectors.nvcUrl FROM tblTitles, tblDirectors WHERE tblDirectors.intID = intDirector AND tblTitles.intID = 1"))
+    End Sub
+
+    <Fact>
     Public Sub DeleteAfterYesRemovesTheTitleItsLinksAndActorsLeftWithoutATitle()
         Dim strTarget As String = Install()
         Seed(strTarget)

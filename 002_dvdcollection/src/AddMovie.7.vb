@@ -54,7 +54,7 @@ Partial Public Class AddMovie
         End If
 
         'Update certified from date if date was provided.
-        If txtDVDRelease.Text <> "" Then strCertificationRelease = "#" & CDate(txtDVDRelease.Text) & "#" Else strCertificationRelease = "NULL"
+        If txtDVDRelease.Text <> "" Then strCertificationRelease = "#" & CDate(txtDVDRelease.Text).ToString("yyyy-MM-dd") & "#" Else strCertificationRelease = "NULL"
 
         'Determine cover width and height.
         intCoverWidth = 0
@@ -97,7 +97,8 @@ Partial Public Class AddMovie
                     Dim clsWebClient As New System.Net.WebClient
                     Dim strHTML As String = ""
 
-                    ' Any download error leaves strHTML empty, so the photo step below is skipped.
+                    ' Any download error leaves strHTML empty, so the photo step below is skipped,
+                    ' as it is for a page without a headshot.
                     Try
                         Dim arrHTML As Byte() = clsWebClient.DownloadData(strDirectorUrl)
 
@@ -110,7 +111,7 @@ Partial Public Class AddMovie
 
                     End Try
 
-                    If strHTML <> "" Then
+                    If strHTML <> "" AndAlso InStr(strHTML, "<a name=""headshot") > 0 Then
                         Dim intStart, intEnd As Integer
                         Dim strImageUrl As String
 
@@ -189,7 +190,7 @@ Partial Public Class AddMovie
 
         Dim strUpdateTitle As String
         ' Text fields are cut to 255 characters, except the description. The release date goes in
-        ' as a #...# Jet date literal or NULL.
+        ' as a #yyyy-MM-dd# Jet date literal or NULL.
         strUpdateTitle = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(VB.Left(txtLocalTitle.Text, 255)) & "', nvcOriginalTitle = '" & SecureSQL(VB.Left(txtOriginalTitle.Text, 255)) & "', ntxDescription = '" & SecureSQL(txtDescription.Text) & "', nvcDirector = '" & SecureSQL(VB.Left(txtDirector.Text, 255)) & "', intDirector = " & intDirector & ", intProductionYear = " & CInt(txtProductionYear.Text) & ", datDVDRelease = " & strCertificationRelease & ", intRating = " & CInt(txtRating.Text) & ", intRuntime = " & CInt(txtRuntime.Text) & ", intGenre = " & intGenre & ", nvcFolder = '" & SecureSQL(VB.Left(strFolder, 255)) & "', nvcCover = '" & SecureSQL(VB.Left(OpenCoverFile.FileName, 255)) & "', intCoverWidth = " & intCoverWidth & ", intCoverHeight = " & intCoverHeight & ", nvcUrl = '" & SecureSQL(VB.Left(txtUrl.Text, 255)) & "', nvcTrailerUrl = '" & SecureSQL(VB.Left(txtTrailerUrl.Text, 255)) & "', bitOnline = " & rbtOnline.Checked & ", intOfflineNumber = " & intDiscNumber & ", nvcTagLine = '" & SecureSQL(VB.Left(txtTagLine.Text, 255)) & "', bitWatched = " & chkWatched.Checked & ", intCertification = " & intMPAARating & ", nvcCertificationCause = '" & SecureSQL(VB.Left(txtMPAARatingCause.Text, 255)) & "' WHERE intId = " & intMovieId & ";"
 
         objConnection.Execute(strUpdateTitle)
