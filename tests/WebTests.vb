@@ -134,15 +134,25 @@ Public Class WebTests
         Using objForm As AddMovie = Opened()
             objForm.txtSearch.Text = "winter"
             Dim strDialogSearch As String = Nothing
-            Answering(Sub() CallPrivate(objForm, "btnImportCover_Click", Nothing, EventArgs.Empty),
+            Dim lstMessages As List(Of String) = Answering(Sub() CallPrivate(objForm, "btnImportCover_Click", Nothing, EventArgs.Empty),
                 objDialog:=Sub(objDialog)
                                Dim objImport As ImportCover = DirectCast(objDialog, ImportCover)
                                strDialogSearch = objImport.txtSearch.Text
-                               objImport.btnSearch.PerformClick()
-                               objImport.lstResults.SelectedIndex = 0
-                               objImport.DialogResult = DialogResult.OK
+                               ' After this tick, so that the timer answers the message box.
+                               objImport.BeginInvoke(
+                                   Sub()
+                                       ' A shop page whose cover link leads nowhere.
+                                       objImport.txtSearch.Text = "garden"
+                                       objImport.btnSearch.PerformClick()
+                                       objImport.lstResults.SelectedIndex = 0
+                                       objImport.txtSearch.Text = strDialogSearch
+                                       objImport.btnSearch.PerformClick()
+                                       objImport.lstResults.SelectedIndex = 0
+                                       objImport.DialogResult = DialogResult.OK
+                                   End Sub)
                            End Sub)
             Assert.Equal("winter", strDialogSearch)
+            Assert.Equal({"The page has no cover."}, lstMessages)
             Assert.Equal(New Drawing.Size(300, 420), objForm.picCover.Image.Size)
             Assert.Equal("", objForm.OpenCoverFile.FileName)
         End Using

@@ -28,9 +28,8 @@ Public Class ImportCover
         Me.AcceptButton.DialogResult = DialogResult.OK
 
         'Take the search text from the calling form so we won't have to re-ask for input
-        For Each curControl As Control In Form.ActiveForm.Controls
-            ' This runs in Load, before the dialog is activated, so ActiveForm still refers to the
-            ' calling form.
+        For Each curControl As Control In Me.Owner.Controls
+            ' The calling form opens this dialog with itself as the owner.
             If TypeOf curControl Is TextBox Then
                 If curControl.Name = "txtSearch" Then
                     If Not curControl.Text = "" Then
@@ -149,6 +148,7 @@ Public Class ImportCover
             Dim intPosition As Integer
 
             aryMovieUrls.Clear()
+            lstResults.Items.Clear()
 
             lblStatus.Text = LocalizationString(10037)
             Application.DoEvents()
@@ -251,16 +251,22 @@ Public Class ImportCover
 
                 ' Finds the cover table, then the first "<a href=" after it. The +9 skips those 8
                 ' characters and one more, and the URL ends just before the quote that precedes
-                ' ">".
-                intStrStartPosition2 = InStr(InStr(strBuffer, "<table border=0 align=left><tr><td valign=top align=center>"), strBuffer, "<a href=") + 9
-                intStrEndPosition2 = InStr(intStrStartPosition2, strBuffer, Chr(34) & ">")
+                ' ">". A page without the table, a failed download or data that is no picture
+                ' count as no cover.
+                Try
+                    intStrStartPosition2 = InStr(InStr(strBuffer, "<table border=0 align=left><tr><td valign=top align=center>"), strBuffer, "<a href=") + 9
+                    intStrEndPosition2 = InStr(intStrStartPosition2, strBuffer, Chr(34) & ">")
 
-                lblStatus.Text = LocalizationString(10132)
-                Application.DoEvents()
-                picCover.Image = System.Drawing.Image.FromStream(objWebClient.OpenRead(Mid(strBuffer, intStrStartPosition2, intStrEndPosition2 - intStrStartPosition2)))
+                    lblStatus.Text = LocalizationString(10132)
+                    Application.DoEvents()
+                    picCover.Image = System.Drawing.Image.FromStream(objWebClient.OpenRead(Mid(strBuffer, intStrStartPosition2, intStrEndPosition2 - intStrStartPosition2)))
 
-                lblStatus.Text = LocalizationString(10133)
-                Application.DoEvents()
+                    lblStatus.Text = LocalizationString(10133)
+                    Application.DoEvents()
+                Catch objException As Exception
+                    picCover.Image = Nothing
+                    MsgBox(LocalizationString(10134))
+                End Try
 
             Else
                 picCover.Image = Nothing
