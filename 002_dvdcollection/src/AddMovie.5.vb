@@ -9,6 +9,7 @@ Partial Public Class AddMovie
         If dlgresult = System.Windows.Forms.DialogResult.OK Then
             strFilename = OpenCoverFile.FileName()
             imgTemp = System.Drawing.Image.FromFile(strFilename)
+            If picCover.Image IsNot Nothing Then picCover.Image.Dispose()
             picCover.Image = imgTemp
             ' Fills only an empty box, so text the user typed is kept.
             If txtSearch.Text = "" Then

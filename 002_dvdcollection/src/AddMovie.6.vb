@@ -228,6 +228,7 @@ Partial Public Class AddMovie
                 End If
             Next
         End If
+        objCon.Close()
         lblStatus.Text = LocalizationString(10071)
         'reset fields
         txtLocalTitle.Text = ""

@@ -217,10 +217,10 @@ Partial Public Class AddMovie
 
     ''' <summary>
     ''' Selecting an actor copies the name into the text box and switches the button to its edit
-    ''' caption.
+    ''' caption; clearing the selection switches it back.
     ''' </summary>
     Private Sub lstActors_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstActors.SelectedIndexChanged
-        btnAddEditActor.Text = LocalizationString(10076)
+        btnAddEditActor.Text = LocalizationString(If(lstActors.SelectedIndex > -1, 10076, 10028))
         If lstActors.SelectedIndex > -1 Then
             txtActor.Text = lstActors.Items(lstActors.SelectedIndex)
         End If
