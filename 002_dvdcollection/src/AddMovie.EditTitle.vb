@@ -6,8 +6,6 @@ Imports Microsoft.Win32
 Partial Public Class AddMovie
     Inherits System.Windows.Forms.Form
 
-    ' Extra declarations
-
     Private Sub SetLocalizationStrings()
         ' Set all  the strings according to the users language
         lblSearch.Text = LocalizationString(10000)

@@ -9,12 +9,6 @@ Imports System.Drawing.Imaging
 Partial Public Class AddMovie
     Inherits System.Windows.Forms.Form
 
-
-#Region " Windows Form Designer generated code "
-
-
-#End Region
-
     Private Sub btnFixTaglines_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim objCn As OleDbConnection
         Dim objCmd As OleDbCommand

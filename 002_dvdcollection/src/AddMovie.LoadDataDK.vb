@@ -9,11 +9,6 @@ Imports System.Web
 Partial Public Class AddMovie
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
-
     Private Sub LoadDataDK()
         Dim i, varMovieYear, varRating, varRuntime, inttemp, intPos As Integer
         Dim strPreLocalTitle As String

@@ -4,15 +4,6 @@ Imports System.Text
 Partial Public Class AddMovie
 	Inherits Form
 
-#Region "Private Variables"
-
-#End Region
-
-#Region "Controls"
-
-#End Region
-
-
 #Region "Private Subs"
 
 	''' <summary>

@@ -8,14 +8,6 @@ Imports System.Text
 Partial Public Class AddMovie
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
-#Region " Member Vars "
-
-#End Region
-
 #Region " Localization "
 
   Private Function LocalizationString(ByVal intStringId As Integer)

@@ -5,9 +5,7 @@ Imports System.Resources
 Imports System.Data.OleDb
 Partial Public Class AddMovie
     Inherits System.Windows.Forms.Form
-#Region "Windows Form Designer generated code "
-#End Region
-	
+
 	Private Sub UpgradeDatabase()
 		Dim objConnection As OleDbConnection
 		objConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "dvdcollection.mdb;")
