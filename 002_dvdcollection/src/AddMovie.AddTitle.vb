@@ -10,7 +10,7 @@ Partial Public Class AddMovie
         If strFolder = Nothing Then strFolder = ""
         If intDiscNumber = Nothing Then intDiscNumber = 0
         Dim path As String = GetInstallPath()
-        Dim dblBoxWidth, dblBoxHeight, intGenreId, intDirectorId, intCertificationID, intTitleID, intActorID As Integer
+        Dim intBoxWidth, intBoxHeight, intGenreId, intDirectorId, intCertificationID, intTitleID, intActorID As Integer
         Dim objCon, strDvdRelease, objRes As Object
         Dim strCommand, strSql As String
         objCon = CreateObject("ADODB.Connection")
@@ -40,13 +40,13 @@ Partial Public Class AddMovie
             strDvdRelease = "NULL"
         End If
         'get box height and width
-        dblBoxWidth = 0
-        dblBoxHeight = 0
+        intBoxWidth = 0
+        intBoxHeight = 0
         If Not OpenCoverFile.FileName = "" Then
             ' The box size is the cover image's pixel size, and stays 0 when no cover file was
             ' chosen.
-            dblBoxWidth = picCover.Image.Width
-            dblBoxHeight = picCover.Image.Height
+            intBoxWidth = picCover.Image.Width
+            intBoxHeight = picCover.Image.Height
         End If
         'insert director if there is one, otherwise, get id
         strSql = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(txtDirector.Text) & "'"
@@ -72,12 +72,12 @@ Partial Public Class AddMovie
                     Dim objSourceCode As WebClient = New WebClient()
                     Dim strPageContents As String = ""
                     Try
-                        Dim aryTmpDirectorName As Byte() = objSourceCode.DownloadData(strDirectorUrl)
+                        Dim aryDirectorPage As Byte() = objSourceCode.DownloadData(strDirectorUrl)
                         lblStatus.Text = "Parsing director information..."
                         Application.DoEvents()
                         ' Download errors are swallowed and leave the page empty, which skips the
                         ' photo step. The bytes are decoded with the system's default code page.
-                        strPageContents = UnicodeEncoding.Default.GetString(aryTmpDirectorName)
+                        strPageContents = Encoding.Default.GetString(aryDirectorPage)
                     Catch ex As Exception
                     End Try
                     If Not strPageContents = "" AndAlso InStr(strPageContents, "<a name=""headshot", CompareMethod.Binary) > 0 Then
@@ -149,7 +149,7 @@ Partial Public Class AddMovie
         ' Val reads only the leading number ("7.5 stars" gives 7.5) and Str always writes "." as
         ' the decimal point, whatever the culture. The checkbox states go into the SQL as True or
         ' False. Every text field but the description is cut to 255 characters.
-        strCommand = "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, intGenre, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, nvcUrl, nvcTrailerUrl, bitOnline, intOfflineNumber, nvcTagLine, bitWatched, intCertification, nvcCertificationCause) VALUES ('" & SecureSQL(Strings.Left(txtLocalTitle.Text, 255)) & "','" & SecureSQL(Strings.Left(txtOriginalTitle.Text, 255)) & "','" & SecureSQL(txtDescription.Text) & "','" & SecureSQL(Strings.Left(txtDirector.Text, 255)) & "'," & intDirectorId & "," & CInt(txtProductionYear.Text) & ", " & strDvdRelease & ", " & Str(Val(txtRating.Text)) & ", " & Str(Val(txtRuntime.Text)) & ", " & intGenreId & ", '" & SecureSQL(Strings.Left(strFolder, 255)) & "', '" & SecureSQL(Strings.Left(OpenCoverFile.FileName, 255)) & "', " & dblBoxWidth & ", " & dblBoxHeight & ", '" & SecureSQL(Strings.Left(txtUrl.Text, 255)) & "', '" & SecureSQL(Strings.Left(txtTrailerUrl.Text, 255)) & "', " & rbtOnline.Checked & "," & intDiscNumber & ",'" & SecureSQL(Strings.Left(txtTagLine.Text, 255)) & "', " & chkWatched.Checked & "," & intCertificationID & ", '" & SecureSQL(Strings.Left(txtMPAARatingCause.Text, 255)) & "')"
+        strCommand = "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, datDVDRelease, intRating, intRuntime, intGenre, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, nvcUrl, nvcTrailerUrl, bitOnline, intOfflineNumber, nvcTagLine, bitWatched, intCertification, nvcCertificationCause) VALUES ('" & SecureSQL(Strings.Left(txtLocalTitle.Text, 255)) & "','" & SecureSQL(Strings.Left(txtOriginalTitle.Text, 255)) & "','" & SecureSQL(txtDescription.Text) & "','" & SecureSQL(Strings.Left(txtDirector.Text, 255)) & "'," & intDirectorId & "," & CInt(txtProductionYear.Text) & ", " & strDvdRelease & ", " & Str(Val(txtRating.Text)) & ", " & Str(Val(txtRuntime.Text)) & ", " & intGenreId & ", '" & SecureSQL(Strings.Left(strFolder, 255)) & "', '" & SecureSQL(Strings.Left(OpenCoverFile.FileName, 255)) & "', " & intBoxWidth & ", " & intBoxHeight & ", '" & SecureSQL(Strings.Left(txtUrl.Text, 255)) & "', '" & SecureSQL(Strings.Left(txtTrailerUrl.Text, 255)) & "', " & rbtOnline.Checked & "," & intDiscNumber & ",'" & SecureSQL(Strings.Left(txtTagLine.Text, 255)) & "', " & chkWatched.Checked & "," & intCertificationID & ", '" & SecureSQL(Strings.Left(txtMPAARatingCause.Text, 255)) & "')"
         objCon.Execute(strCommand)
         ' The new title's id is taken as the highest intID, which holds only while no other insert
         ' lands between this INSERT and this SELECT.
@@ -185,10 +185,10 @@ Partial Public Class AddMovie
                             Dim objSourceCode As WebClient = New WebClient()
                             Dim strPageContents As String = ""
                             Try
-                                Dim aryTmpActorName As Byte() = objSourceCode.DownloadData(aryActorUrls(intA))
+                                Dim aryActorPage As Byte() = objSourceCode.DownloadData(aryActorUrls(intA))
                                 lblStatus.Text = Replace(Replace(LocalizationString(10069), "%1", intA + 1), "%2", lstActors.Items.Count)
                                 Application.DoEvents()
-                                strPageContents = UnicodeEncoding.Default.GetString(aryTmpActorName)
+                                strPageContents = Encoding.Default.GetString(aryActorPage)
                             Catch ex As Exception
                             End Try
                             If Not strPageContents = "" AndAlso InStr(strPageContents, "<a name=""headshot", CompareMethod.Binary) > 0 Then

@@ -10,7 +10,7 @@ Partial Public Class AddMovie
     Inherits System.Windows.Forms.Form
 
     Private Sub LoadDataDK()
-        Dim i, varMovieYear, varRating, varRuntime, inttemp, intPos As Integer
+        Dim i, intMovieYear, intRating, intRuntime, inttemp, intPos As Integer
         Dim strPreLocalTitle As String
         Dim strOriginalTitle As String
         Dim strDVDRelease, strGenre, strRating As String
@@ -67,9 +67,9 @@ Partial Public Class AddMovie
 
                     Try
                         ' A production year that isn't a whole number is stored as 0.
-                        varMovieYear = CInt(strMoreInfo)
+                        intMovieYear = CInt(strMoreInfo)
                     Catch ex As Exception
-                        varMovieYear = CInt("0000")
+                        intMovieYear = 0
                     End Try
 
                     inttemp = InStr(InStr(strHtml, "DVD release:"), strHtml, "bgcolor=""#E9E9E9"">") + 20
@@ -102,9 +102,9 @@ Partial Public Class AddMovie
                     Try
                         ' The page's rating is doubled. For example, an image named 3.5 gives 7.
                         ' Text that can't be read as a number gives -1.
-                        varRating = CInt(CDbl(strRating) * 2)
+                        intRating = CInt(CDbl(strRating) * 2)
                     Catch ex As Exception
-                        varRating = -1
+                        intRating = -1
                     End Try
 
                     inttemp = InStr(InStr(strHtml, "Mere info:"), strHtml, "<p class") + 14
@@ -139,7 +139,7 @@ Partial Public Class AddMovie
                     End If
 
                     ' These defaults remain when there is no external link or its download fails.
-                    varRuntime = 0
+                    intRuntime = 0
                     strDirector = ""
                     strTrailerUrl = ""
                     strMPAARating = "Unrated"
@@ -181,7 +181,7 @@ Partial Public Class AddMovie
                             End While
 
                             If IsNumeric(tempRuntime) Then
-                                varRuntime = CInt(tempRuntime)
+                                intRuntime = CInt(tempRuntime)
                             End If
 
                             If InStr(strIMDBHtml, "/mpaa") > 0 Then
@@ -340,13 +340,13 @@ Partial Public Class AddMovie
                     ' anywhere leaves the previous contents unchanged.
                     txtLocalTitle.Text = StripeString(strPreLocalTitle)
                     txtOriginalTitle.Text = StripeString(strOriginalTitle)
-                    txtProductionYear.Text = CStr(varMovieYear)
+                    txtProductionYear.Text = CStr(intMovieYear)
                     txtDVDRelease.Text = StripeString(strDVDRelease)
                     txtGenre.Text = StripeString(strGenre)
-                    txtRating.Text = CStr(varRating)
+                    txtRating.Text = CStr(intRating)
                     txtUrl.Text = StripeString(strMoreInfo)
                     txtTrailerUrl.Text = StripeString(strTrailerUrl)
-                    txtRuntime.Text = CStr(varRuntime)
+                    txtRuntime.Text = CStr(intRuntime)
                     txtDescription.Text = StripeMultilineString(strDescription)
                     txtTagLine.Text = ""
                     txtDirector.Text = StripeString(strDirector)

@@ -91,9 +91,8 @@ Partial Public Class AddMovie
 						posStringend = 0
 					End If
 
-					' CInt("0000") is 0, which is also the value shown when the year text does not
-					' parse.
-					intProductionYear = CInt("0000")
+					' The year stays 0 when it is missing or its text does not parse.
+					intProductionYear = 0
 					If posStringstart > 0 Then
 						Dim strYear As String
 						strYear = Mid(responseData, posStringstart, posStringend - posStringstart)
@@ -101,7 +100,7 @@ Partial Public Class AddMovie
 						Try
 							intProductionYear = CInt(strYear)
 						Catch ex As Exception
-							intProductionYear = CInt("0000")
+							intProductionYear = 0
 						End Try
 					Else
 						MsgBox(LocalizationString(10046))
@@ -308,9 +307,9 @@ Partial Public Class AddMovie
 								If posStringstart > 0 Then
 									' The id after "=" must be numeric; otherwise CInt throws to
 									' the outer handler and none of the fields are filled.
-									Dim intVide As Integer = CInt(Mid(strTemp, posStringstart))
+									Dim intVideoId As Integer = CInt(Mid(strTemp, posStringstart))
 
-									Dim strVideoUrl As String = "http://www.videodetective.net/videoad/adredir.asp?publishedid=" & CStr(intVide)
+									Dim strVideoUrl As String = "http://www.videodetective.net/videoad/adredir.asp?publishedid=" & CStr(intVideoId)
 
 									Dim result As String = ""
 
@@ -445,14 +444,14 @@ Partial Public Class AddMovie
 					txtLocalTitle.Text = StripeString(strLocaltitle)
 					txtOriginalTitle.Text = StripeString(strOriginaltitle)
 					txtProductionYear.Text = CStr(intProductionYear)
-					txtDVDRelease.Text = (StripeString(strDVDRelease))
-					txtGenre.Text = StripeString((strGenre))
+					txtDVDRelease.Text = StripeString(strDVDRelease)
+					txtGenre.Text = StripeString(strGenre)
 					txtRating.Text = CStr(intRating)
 					txtUrl.Text = StripeString(strUrl)
 					txtTrailerUrl.Text = StripeString(strTrailerUrl)
 					txtRuntime.Text = CStr(intRuntime)
-					txtDescription.Text = StripeMultilineString((strPlotOutline))
-					txtTagLine.Text = StripeMultilineString((strTagLine))
+					txtDescription.Text = StripeMultilineString(strPlotOutline)
+					txtTagLine.Text = StripeMultilineString(strTagLine)
 					txtDirector.Text = StripeString(strDirector)
 
 					cmbMPAARating.ResetText()

@@ -117,8 +117,8 @@ Partial Public Class AddMovie
         lstResults.Items.Clear()
 
         If InStr(strResponse, "IMDb name and title search") > 0 Then
-          Dim lngTitlePos As Object
-          Dim lngTitleId As Integer
+          Dim lngTitlePos As Integer
+          Dim lngTitleIdEnd As Integer
           Dim lngNamePos As Integer
 
           lngTitlePos = 1
@@ -127,9 +127,9 @@ Partial Public Class AddMovie
             lngNamePos = InStr(lngTitlePos, strResponse, "/title/") + 7
 
             If lngNamePos > 0 Then
-              lngTitleId = InStr(lngNamePos, strResponse, "/")
+              lngTitleIdEnd = InStr(lngNamePos, strResponse, "/")
             Else
-              lngTitleId = 0
+              lngTitleIdEnd = 0
             End If
 
             If lngNamePos > 0 Then
@@ -139,7 +139,7 @@ Partial Public Class AddMovie
 
               ' The id sits between /title/ and the next slash, e.g. /title/tt123/ gives tt123,
               ' length 5.
-              strTitleId = Mid(strResponse, lngNamePos, lngTitleId - lngNamePos)
+              strTitleId = Mid(strResponse, lngNamePos, lngTitleIdEnd - lngNamePos)
               ' The display name is the text between the next ">" and the following "<".
               lngNamePos = InStr(lngNamePos, strResponse, ">")
 
@@ -256,8 +256,8 @@ Partial Public Class AddMovie
 
         lstResults.Items.Clear()
 
-        Dim lngTitlePos As Object
-        Dim lngTitleId As Integer
+        Dim lngTitlePos As Integer
+        Dim lngTitleIdEnd As Integer
         Dim lngNamePos As Integer
 
         ' Matches are only looked for after the Tabeloverskrift1 marker.
@@ -269,13 +269,13 @@ Partial Public Class AddMovie
           ' equals sign and runs up to the closing double quote of the link.
           lngNamePos = InStr(lngTitlePos, strResponse, "film_fakta.asp?dvd_id=") + 22
 
-          lngTitleId = InStr(lngNamePos, strResponse, """")
+          lngTitleIdEnd = InStr(lngNamePos, strResponse, """")
 
           Dim strTitleId As String
           Dim strTitleName As String
           Dim lngTitleNameEnd As Integer
 
-          strTitleId = Mid(strResponse, lngNamePos, lngTitleId - lngNamePos)
+          strTitleId = Mid(strResponse, lngNamePos, lngTitleIdEnd - lngNamePos)
           lngNamePos = InStr(lngNamePos, strResponse, ">")
 
           lngTitleNameEnd = InStr(lngNamePos, strResponse, "<")

@@ -25,7 +25,7 @@ Partial Public Class AddMovie
 
         'Determine the genre id of the selected genre.
         Dim intGenre As Integer
-        Dim strCertificationRelease As String
+        Dim strDVDRelease As String
         Dim intDirector As Integer
         Dim intCoverWidth As Integer
         Dim intCoverHeight As Integer
@@ -36,7 +36,7 @@ Partial Public Class AddMovie
         ' An unknown genre is inserted, then selected again to get its new id. The id stays 0 if
         ' that second lookup still finds nothing.
         If objRecordset.EOF = True Then
-            Dim strInsertGenres As Object = "INSERT INTO tblGenres (nvcName) VALUES ('" & SecureSQL(txtGenre.Text) & "')"
+            Dim strInsertGenres As String = "INSERT INTO tblGenres (nvcName) VALUES ('" & SecureSQL(txtGenre.Text) & "')"
 
             objConnection.Execute(strInsertGenres)
 
@@ -53,8 +53,8 @@ Partial Public Class AddMovie
             intGenre = objRecordset.Fields("intID").Value
         End If
 
-        'Update certified from date if date was provided.
-        If txtDVDRelease.Text <> "" Then strCertificationRelease = "#" & CDate(txtDVDRelease.Text).ToString("yyyy-MM-dd") & "#" Else strCertificationRelease = "NULL"
+        'The DVD release date, if one was given.
+        If txtDVDRelease.Text <> "" Then strDVDRelease = "#" & CDate(txtDVDRelease.Text).ToString("yyyy-MM-dd") & "#" Else strDVDRelease = "NULL"
 
         'Determine cover width and height.
         intCoverWidth = 0
@@ -72,7 +72,7 @@ Partial Public Class AddMovie
         objRecordset.Open(strSQL, objConnection)
 
         If objRecordset.EOF = True Then
-            'Handles old versions where directors wasn?t stored in tblDirectors.
+            'Handles old versions where directors wasn't stored in tblDirectors.
             Dim strInsertDirectors As String = "INSERT INTO tblDirectors (nvcName, nvcUrl) VALUES ('" & SecureSQL(txtDirector.Text) & "', '" & SecureSQL(strDirectorUrl) & "')"
 
             objConnection.Execute(strInsertDirectors)
@@ -135,14 +135,14 @@ Partial Public Class AddMovie
                             picActor.Image = Image.FromStream(IO.File.OpenRead(strInstallPath & "Photos\Director" & intDirector & ".jpg"))
 
                             Dim intImageWidth, intImageHeight As Integer
-                            Dim strUpdateActor As String
+                            Dim strUpdateDirector As String
 
                             intImageWidth = picActor.Image.Width
                             intImageHeight = picActor.Image.Height
 
-                            strUpdateActor = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\Director" & intDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strImageUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & intDirector
+                            strUpdateDirector = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strInstallPath) & "Photos\Director" & intDirector & ".jpg', nvcImageUrl = '" & SecureSQL(strImageUrl) & "', intImageWidth = " & intImageWidth & ", intImageHeight = " & intImageHeight & " WHERE intID = " & intDirector
 
-                            objConnection.Execute(strUpdateActor)
+                            objConnection.Execute(strUpdateDirector)
                         End If
                     End If
                 End If
@@ -161,7 +161,7 @@ Partial Public Class AddMovie
         ' Same pattern as genres: an unknown certification is inserted, then looked up again for
         ' its id.
         If objRecordset.EOF = True Then
-            Dim strInsertMPAARating As Object = "INSERT INTO tblCertifications (nvcName) VALUES ('" & SecureSQL(cmbMPAARating.Items(cmbMPAARating.SelectedIndex)) & "')"
+            Dim strInsertMPAARating As String = "INSERT INTO tblCertifications (nvcName) VALUES ('" & SecureSQL(cmbMPAARating.Items(cmbMPAARating.SelectedIndex)) & "')"
 
             objConnection.Execute(strInsertMPAARating)
 
@@ -191,7 +191,7 @@ Partial Public Class AddMovie
         Dim strUpdateTitle As String
         ' Text fields are cut to 255 characters, except the description. The release date goes in
         ' as a #yyyy-MM-dd# Jet date literal or NULL.
-        strUpdateTitle = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(VB.Left(txtLocalTitle.Text, 255)) & "', nvcOriginalTitle = '" & SecureSQL(VB.Left(txtOriginalTitle.Text, 255)) & "', ntxDescription = '" & SecureSQL(txtDescription.Text) & "', nvcDirector = '" & SecureSQL(VB.Left(txtDirector.Text, 255)) & "', intDirector = " & intDirector & ", intProductionYear = " & CInt(txtProductionYear.Text) & ", datDVDRelease = " & strCertificationRelease & ", intRating = " & CInt(txtRating.Text) & ", intRuntime = " & CInt(txtRuntime.Text) & ", intGenre = " & intGenre & ", nvcFolder = '" & SecureSQL(VB.Left(strFolder, 255)) & "', nvcCover = '" & SecureSQL(VB.Left(OpenCoverFile.FileName, 255)) & "', intCoverWidth = " & intCoverWidth & ", intCoverHeight = " & intCoverHeight & ", nvcUrl = '" & SecureSQL(VB.Left(txtUrl.Text, 255)) & "', nvcTrailerUrl = '" & SecureSQL(VB.Left(txtTrailerUrl.Text, 255)) & "', bitOnline = " & rbtOnline.Checked & ", intOfflineNumber = " & intDiscNumber & ", nvcTagLine = '" & SecureSQL(VB.Left(txtTagLine.Text, 255)) & "', bitWatched = " & chkWatched.Checked & ", intCertification = " & intMPAARating & ", nvcCertificationCause = '" & SecureSQL(VB.Left(txtMPAARatingCause.Text, 255)) & "' WHERE intId = " & intMovieId & ";"
+        strUpdateTitle = "UPDATE tblTitles SET nvcLocalTitle = '" & SecureSQL(VB.Left(txtLocalTitle.Text, 255)) & "', nvcOriginalTitle = '" & SecureSQL(VB.Left(txtOriginalTitle.Text, 255)) & "', ntxDescription = '" & SecureSQL(txtDescription.Text) & "', nvcDirector = '" & SecureSQL(VB.Left(txtDirector.Text, 255)) & "', intDirector = " & intDirector & ", intProductionYear = " & CInt(txtProductionYear.Text) & ", datDVDRelease = " & strDVDRelease & ", intRating = " & CInt(txtRating.Text) & ", intRuntime = " & CInt(txtRuntime.Text) & ", intGenre = " & intGenre & ", nvcFolder = '" & SecureSQL(VB.Left(strFolder, 255)) & "', nvcCover = '" & SecureSQL(VB.Left(OpenCoverFile.FileName, 255)) & "', intCoverWidth = " & intCoverWidth & ", intCoverHeight = " & intCoverHeight & ", nvcUrl = '" & SecureSQL(VB.Left(txtUrl.Text, 255)) & "', nvcTrailerUrl = '" & SecureSQL(VB.Left(txtTrailerUrl.Text, 255)) & "', bitOnline = " & rbtOnline.Checked & ", intOfflineNumber = " & intDiscNumber & ", nvcTagLine = '" & SecureSQL(VB.Left(txtTagLine.Text, 255)) & "', bitWatched = " & chkWatched.Checked & ", intCertification = " & intMPAARating & ", nvcCertificationCause = '" & SecureSQL(VB.Left(txtMPAARatingCause.Text, 255)) & "' WHERE intId = " & intMovieId & ";"
 
         objConnection.Execute(strUpdateTitle)
 

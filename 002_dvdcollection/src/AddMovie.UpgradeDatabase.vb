@@ -125,7 +125,7 @@ Partial Public Class AddMovie
 					If InStr(strRawData, "http://videodetective.com/home.asp?PublishedID=") = 0 Then Exit Try
 					Dim intPosStart, intPosEnd, intPublishedID As Integer
 					intPosStart = InStr(strRawData, "http://videodetective.com/home.asp?PublishedID=")
-					intPosEnd = InStr(intPosStart, strRawData, Chr(34))
+					intPosEnd = InStr(intPosStart, strRawData, ControlChars.Quote)
 					Dim strVDUrl As String
 					strVDUrl = Mid(strRawData, intPosStart, intPosEnd - intPosStart)
 					intPosStart = InStr(strVDUrl, "=") + 1
@@ -147,9 +147,9 @@ Partial Public Class AddMovie
 					End Try
 					
 					If strDataVDAd = "" Then Exit Try
-					If InStr(strDataVDAd, "<REF HREF=" & Chr(34) & "http://") = 0 Then Exit Try
-					intPosStart = InStr(strDataVDAd, "<REF HREF=" & Chr(34) & "http://") + 11
-					intPosEnd = InStr(intPosStart, strDataVDAd, Chr(34))
+					If InStr(strDataVDAd, "<REF HREF=" & ControlChars.Quote & "http://") = 0 Then Exit Try
+					intPosStart = InStr(strDataVDAd, "<REF HREF=" & ControlChars.Quote & "http://") + 11
+					intPosEnd = InStr(intPosStart, strDataVDAd, ControlChars.Quote)
 					strTrailerVD = Mid(strDataVDAd, intPosStart, intPosEnd - intPosStart)
 					If Not strTrailerVD = "" Then
 						Dim commandUpdate2 As OleDbCommand
@@ -316,9 +316,9 @@ Partial Public Class AddMovie
 				Me.picActor.Image = Image.FromStream(objStream)
 				picActor.Image.Save(objReader.GetString(1), System.Drawing.Imaging.ImageFormat.Jpeg)
 				
-				Dim intWidth, intHeigth As Integer
+				Dim intWidth, intHeight As Integer
 				intWidth = picActor.Image.Width
-				intHeigth = picActor.Image.Height
+				intHeight = picActor.Image.Height
 				
 				Dim objConnection2 As OleDbConnection
 				objConnection2 = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "dvdcollection.mdb;")
@@ -326,7 +326,7 @@ Partial Public Class AddMovie
 				
 				Dim objCommand2 As OleDbCommand
 				objCommand2 = objConnection2.CreateCommand
-				objCommand2.CommandText = "UPDATE tblActors SET intImageWidth = " & CStr(intWidth) & ", intImageHeight = " & CStr(intHeigth) & " WHERE intId = " & CStr(objReader.GetInt32(0))
+				objCommand2.CommandText = "UPDATE tblActors SET intImageWidth = " & CStr(intWidth) & ", intImageHeight = " & CStr(intHeight) & " WHERE intId = " & CStr(objReader.GetInt32(0))
 				objCommand2.ExecuteNonQuery()
 				objStream.Close()
 				System.IO.File.Delete(objReader.GetString(1) & ".jpg")
@@ -346,9 +346,9 @@ Partial Public Class AddMovie
 				Me.picActor.Image = Image.FromStream(objStream)
 				picActor.Image.Save(objReader.GetString(1), System.Drawing.Imaging.ImageFormat.Jpeg)
 				
-				Dim intWidth, intHeigth As Integer
+				Dim intWidth, intHeight As Integer
 				intWidth = picActor.Image.Width
-				intHeigth = picActor.Image.Height
+				intHeight = picActor.Image.Height
 				
 				Dim objConnection2 As OleDbConnection
 				objConnection2 = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetInstallPath() & "dvdcollection.mdb;")
@@ -356,7 +356,7 @@ Partial Public Class AddMovie
 				
 				Dim objCommand2 As OleDbCommand
 				objCommand2 = objConnection2.CreateCommand
-				objCommand2.CommandText = "UPDATE tblDirectors SET intImageWidth = " & CStr(intWidth) & ", intImageHeight = " & CStr(intHeigth) & " WHERE intId = " & CStr(objReader.GetInt32(0))
+				objCommand2.CommandText = "UPDATE tblDirectors SET intImageWidth = " & CStr(intWidth) & ", intImageHeight = " & CStr(intHeight) & " WHERE intId = " & CStr(objReader.GetInt32(0))
 				objCommand2.ExecuteNonQuery()
 				objStream.Close()
 				System.IO.File.Delete(objReader.GetString(1) & ".jpg")
@@ -422,7 +422,7 @@ Partial Public Class AddMovie
 	End Sub
 	
 	Private Sub txtSearch_KeyPressed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSearch.KeyPress
-		If e.KeyChar = Chr(13) Then
+		If e.KeyChar = ControlChars.Cr Then
 			btnSearch_Click(Nothing, Nothing)
 		End If
 	End Sub

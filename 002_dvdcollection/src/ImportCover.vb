@@ -69,13 +69,13 @@ Public Class ImportCover
             xmlStr = xmlLocalization.SelectSingleNode("/localization/str[@id = '" & intStringId & "']")
 
             If Not xmlStr Is Nothing Then
-                Return (xmlStr.InnerText)
+                Return xmlStr.InnerText
             Else
-                Return ("Localization failed: " & intStringId)
+                Return "Localization failed: " & intStringId
             End If
 
         Else
-            Return ("Localization failed: " & intStringId)
+            Return "Localization failed: " & intStringId
         End If
 
     End Function
@@ -246,20 +246,20 @@ Public Class ImportCover
 
             If InStr(strBuffer, "see larger picture") Then
 
-                Dim intStrStartPosition2 As Integer
-                Dim intStrEndPosition2 As Integer
+                Dim intStrStartPosition As Integer
+                Dim intStrEndPosition As Integer
 
                 ' Finds the cover table, then the first "<a href=" after it. The +9 skips those 8
                 ' characters and one more, and the URL ends just before the quote that precedes
                 ' ">". A page without the table, a failed download or data that is no picture
                 ' count as no cover.
                 Try
-                    intStrStartPosition2 = InStr(InStr(strBuffer, "<table border=0 align=left><tr><td valign=top align=center>"), strBuffer, "<a href=") + 9
-                    intStrEndPosition2 = InStr(intStrStartPosition2, strBuffer, Chr(34) & ">")
+                    intStrStartPosition = InStr(InStr(strBuffer, "<table border=0 align=left><tr><td valign=top align=center>"), strBuffer, "<a href=") + 9
+                    intStrEndPosition = InStr(intStrStartPosition, strBuffer, ControlChars.Quote & ">")
 
                     lblStatus.Text = LocalizationString(10132)
                     Application.DoEvents()
-                    picCover.Image = System.Drawing.Image.FromStream(objWebClient.OpenRead(Mid(strBuffer, intStrStartPosition2, intStrEndPosition2 - intStrStartPosition2)))
+                    picCover.Image = System.Drawing.Image.FromStream(objWebClient.OpenRead(Mid(strBuffer, intStrStartPosition, intStrEndPosition - intStrStartPosition)))
 
                     lblStatus.Text = LocalizationString(10133)
                     Application.DoEvents()
@@ -288,7 +288,7 @@ Public Class ImportCover
         regKey = Registry.LocalMachine
         subKey = regKey.OpenSubKey("Software")
         subKey = subKey.OpenSubKey("My DVD Collection")
-        Return (subKey.GetValue("InstallPath", ""))
+        Return subKey.GetValue("InstallPath", "")
 
     End Function
 
