@@ -127,12 +127,12 @@ Public Class collection
                             Dim xmlFile As New XmlDocument
                             xmlFile.Load(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Microsoft\eHome\ehshell.config")
 
-                            Dim ParentalControllNode As XmlNode = xmlFile.SelectSingleNode("/eHomeConfig/ParentalControl")
-                            If ParentalControllNode IsNot Nothing Then
+                            Dim ParentalControlNode As XmlNode = xmlFile.SelectSingleNode("/eHomeConfig/ParentalControl")
+                            If ParentalControlNode IsNot Nothing Then
                                 ' The XPath starts with //, so it searches the whole document, not
                                 ' only the ParentalControl element. The same holds for
                                 ' MPAA_MaxAllowed, MPAA_BlockUnrated and PIN.
-                                Dim EnabledNode As XmlNode = ParentalControllNode.SelectSingleNode("//MPAA_Enable")
+                                Dim EnabledNode As XmlNode = ParentalControlNode.SelectSingleNode("//MPAA_Enable")
                                 If EnabledNode IsNot Nothing Then
                                     ' Only the exact text 'false' turns rating checks off; any other
                                     ' value keeps them on.
@@ -152,7 +152,7 @@ Public Class collection
                                         If LCase(strMovieRating) <> "unrated" Then
                                             Dim EHomeMaxMappingList As String() = {"Default", "MPAA_G", "MPAA_PG", "MPAA_PG_13", "MPAA_R", "MPAA_NC_17", "MPAA_X"}
 
-                                            Dim MaxMappingNode As XmlNode = ParentalControllNode.SelectSingleNode("//MPAA_MaxAllowed")
+                                            Dim MaxMappingNode As XmlNode = ParentalControlNode.SelectSingleNode("//MPAA_MaxAllowed")
                                             If MaxMappingNode IsNot Nothing Then
 
                                                 'IMPORTANT: This makes "Allowed" decisions. 0 is the least value. 
@@ -192,11 +192,11 @@ Public Class collection
                                         Else
                                             'EMOVIE RATING IS UNRATED
 
-                                            Dim UnRatdNode As XmlNode = xmlFile.SelectSingleNode("//MPAA_BlockUnrated")
+                                            Dim UnratedNode As XmlNode = xmlFile.SelectSingleNode("//MPAA_BlockUnrated")
                                             ' Unrated titles are shown only when MPAA_BlockUnrated
                                             ' exists and is exactly 'false'.
-                                            If UnRatdNode IsNot Nothing Then
-                                                If UnRatdNode.InnerText = "false" Then
+                                            If UnratedNode IsNot Nothing Then
+                                                If UnratedNode.InnerText = "false" Then
                                                     Return True
                                                 Else
                                                     Return False
@@ -243,9 +243,9 @@ Public Class collection
         ' Unlike IsTitleAllowed, a missing or unreadable ehshell.config throws to the caller here.
         xmlFile.Load(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Microsoft\eHome\ehshell.config")
 
-        Dim ParentalControllNode As XmlNode = xmlFile.SelectSingleNode("/eHomeConfig/ParentalControl")
-        If ParentalControllNode IsNot Nothing Then
-            Dim PINNode As XmlNode = ParentalControllNode.SelectSingleNode("//PIN")
+        Dim ParentalControlNode As XmlNode = xmlFile.SelectSingleNode("/eHomeConfig/ParentalControl")
+        If ParentalControlNode IsNot Nothing Then
+            Dim PINNode As XmlNode = ParentalControlNode.SelectSingleNode("//PIN")
 
             If PINNode IsNot Nothing Then
                 Dim strPinFromXML As String = PINNode.InnerText
@@ -273,16 +273,16 @@ Public Class collection
     Public Function DisableNotWatchedCheckbox() As Boolean
         Dim xmlConfig As New XmlDocument
         Dim xmlNode As XmlNode
-        Dim objResult As String
+        Dim strValue As String
 
         xmlConfig.Load(GetInstallPath() & "dvdcollection.exe.config")
 
         xmlNode = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'DisableNotWatchedCheckbox']")
 
         If xmlNode IsNot Nothing Then
-            objResult = GetNodeAttribute(xmlNode, "value", "")
+            strValue = GetNodeAttribute(xmlNode, "value", "")
 
-            If objResult = "true" Then
+            If strValue = "true" Then
                 Return True
             Else
                 Return False
@@ -294,16 +294,16 @@ Public Class collection
     Public Function DisableOnlineCheckbox() As Boolean
         Dim xmlConfig As New XmlDocument
         Dim xmlNode As XmlNode
-        Dim objResult As String
+        Dim strValue As String
 
         xmlConfig.Load(GetInstallPath() & "dvdcollection.exe.config")
 
         xmlNode = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'DisableOnlineCheckbox']")
 
         If xmlNode IsNot Nothing Then
-            objResult = GetNodeAttribute(xmlNode, "value", "")
+            strValue = GetNodeAttribute(xmlNode, "value", "")
 
-            If objResult = "true" Then
+            If strValue = "true" Then
                 Return True
             Else
                 Return False
@@ -324,9 +324,9 @@ Public Class collection
         Dim xmlNodeCollection As XmlNodeList
         Dim xmlNode As XmlNode
 
-        Dim objResult As ArrayList
-        Dim saResult2 As ArrayList
-        Dim strResult3 As String
+        Dim arySortings As ArrayList
+        Dim aryFields As ArrayList
+        Dim strSorting As String
         xmlConfig.Load(GetInstallPath() & "dvdcollection.exe.config")
 
         xmlNode = xmlConfig.SelectSingleNode("configuration/appSettings/sortingOptions/view[@name = '" & strName & "']")
@@ -334,21 +334,21 @@ Public Class collection
         If xmlNode IsNot Nothing Then
             xmlNodeCollection = xmlNode.SelectNodes("sorting[@display = 'true']")
 
-            objResult = New ArrayList
+            arySortings = New ArrayList
 
             For Each xmlSorting As XmlNode In xmlNodeCollection
-                saResult2 = New ArrayList
+                aryFields = New ArrayList
 
-                saResult2.Add("'" & GetNodeAttribute(xmlSorting, "name", "") & "'")
-                saResult2.Add("'" & GetNodeAttribute(xmlSorting, "field", "") & "'")
-                saResult2.Add("'" & GetNodeAttribute(xmlSorting, "direction", "") & "'")
+                aryFields.Add("'" & GetNodeAttribute(xmlSorting, "name", "") & "'")
+                aryFields.Add("'" & GetNodeAttribute(xmlSorting, "field", "") & "'")
+                aryFields.Add("'" & GetNodeAttribute(xmlSorting, "direction", "") & "'")
 
-                strResult3 = "new Array(" & Join(saResult2.ToArray, ",") & ")"
+                strSorting = "new Array(" & Join(aryFields.ToArray, ",") & ")"
 
-                objResult.Add(strResult3)
+                arySortings.Add(strSorting)
             Next
 
-            Return Join(objResult.ToArray, "|")
+            Return Join(arySortings.ToArray, "|")
         Else
             Return Nothing
         End If
@@ -360,16 +360,16 @@ Public Class collection
     Private Function IsParentalControlsEnabled() As Boolean
         Dim xmlConfig As New XmlDocument
         Dim xmlNode As XmlNode
-        Dim objResult As String
+        Dim strValue As String
 
         xmlConfig.Load(GetInstallPath() & "dvdcollection.exe.config")
 
         xmlNode = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'DisableParentalControls']")
 
         If xmlNode IsNot Nothing Then
-            objResult = GetNodeAttribute(xmlNode, "value", "")
+            strValue = GetNodeAttribute(xmlNode, "value", "")
 
-            If objResult = "true" Then
+            If strValue = "true" Then
                 Return False
             Else
                 Return True
@@ -381,16 +381,16 @@ Public Class collection
     Public Function GetProgramTitle() As String
         Dim xmlConfig As New XmlDocument
         Dim xmlNode As XmlNode
-        Dim objResult As String
+        Dim strValue As String
 
         xmlConfig.Load(GetInstallPath() & "dvdcollection.exe.config")
 
         xmlNode = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'ProgramTitle']")
 
         If xmlNode IsNot Nothing Then
-            objResult = GetNodeAttribute(xmlNode, "value", "")
+            strValue = GetNodeAttribute(xmlNode, "value", "")
 
-            Return objResult
+            Return strValue
         Else
             Return "dvd collection" 'default value
         End If
@@ -477,14 +477,14 @@ Public Class collection
                     If Directory.Exists(strFolder) Then
                         ' Takes whichever matching file GetFiles lists first; disc images and
                         ' video files are not ranked.
-                        For Each File As String In Directory.GetFiles(strFolder)
+                        For Each strFile As String In Directory.GetFiles(strFolder)
                             ' The extension is the text after the last '.', lowercased, so
                             ' 'D:\Films\Movie.ISO' gives 'iso'. A name without a dot yields the
                             ' whole path, which does not match.
-                            Dim FileExtension As String = LCase(Mid(File, InStrRev(File, ".") + 1, Len(File) - InStrRev(File, ".")))
+                            Dim FileExtension As String = LCase(Mid(strFile, InStrRev(strFile, ".") + 1, Len(strFile) - InStrRev(strFile, ".")))
                             If FileExtension = "img" Or FileExtension = "iso" Or FileExtension = "nrg" Or FileExtension = "avi" Or FileExtension = "mpg" Or FileExtension = "mpeg" Or FileExtension = "wmv" Or FileExtension = "mp4" Then
                                 'We found a something we can play
-                                Return File
+                                Return strFile
                             End If
                         Next
                     Else
@@ -721,7 +721,7 @@ Public Class collection
     ''' one.
     ''' </summary>
     Public Function GetFocusTable(ByVal strViewMode As String, ByVal strOrderBy As String, ByVal strOrderDirection As String, ByVal strFilterType As String, ByVal strFilterValue As String, ByVal intColumns As Integer, ByVal intOrdinaryItems As Integer, Optional ByVal bolOnlineOnly As Boolean = False, Optional ByVal bolWatchedOnly As Boolean = False) As String
-        Dim intResult As Integer
+        Dim intItemId As Integer
 
         Dim objConnection As OleDbConnection
         Dim objCommand As OleDbCommand
@@ -888,7 +888,7 @@ Public Class collection
                     End If
 
 
-                    intResult = objReader.GetValue(0)
+                    intItemId = objReader.GetValue(0)
 
                     If Not objReader.IsDBNull(1) Then
                         strTitle = objReader.GetValue(1)
@@ -984,12 +984,12 @@ Public Class collection
                              "<img src=""Images/clear.gif"" style=""height: " & intCoverHeightTemp & "px; width: " & intCoverWidthTemp & "px; filter:progid:DXImageTransform.Microsoft.AlphaImageLoader(src='" & Replace(Replace(Replace(strCover, "'", "%27"), "(", "%28"), ")", "%29") & "', sizingMethod='scale')"" width=""" & intCoverWidthTemp & """ height=""" & intCoverHeightTemp & """></td>" & _
                             "</tr>" & _
                         "</table>"
-                    Dim strResult3 As String
+                    Dim strItem As String
                     ' Each item becomes one JavaScript array literal: four neighbour ids, five CSS
                     ' class names, an empty slot, the click handler text, the title and the
                     ' tagline. Title quotes are escaped for the single-quoted string.
-                    strResult3 = "new Array(" & intNavigatorLeft & "," & intNavigatorRight & "," & intNavigatorUp & "," & intNavigatorDown & ",'btnMedia_focus','btnMedia_nofocus','btnMedia_dormant','btnMediaTable_dormant','btnMediaTable_nofocus','','openElement(\'" & strViewMode & "\'," & intResult & ")','" & Replace(strTitle, "'", "\'") & "','" & strCoverCopy & "')"
-                    strResult = strResult & strResult3 & "|"
+                    strItem = "new Array(" & intNavigatorLeft & "," & intNavigatorRight & "," & intNavigatorUp & "," & intNavigatorDown & ",'btnMedia_focus','btnMedia_nofocus','btnMedia_dormant','btnMediaTable_dormant','btnMediaTable_nofocus','','openElement(\'" & strViewMode & "\'," & intItemId & ")','" & Replace(strTitle, "'", "\'") & "','" & strCoverCopy & "')"
+                    strResult = strResult & strItem & "|"
 
                     Dim intHorizontalMargin As Integer = 228
 
