@@ -113,14 +113,14 @@ Imports System.IO
 
         'TITLE
 
-        Dim item = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'ProgramName']")
-        If item IsNot Nothing Then
-            SetNodeAttribute(item, "value", strProgramName)
+        Dim xmlProgramName = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'ProgramName']")
+        If xmlProgramName IsNot Nothing Then
+            SetNodeAttribute(xmlProgramName, "value", strProgramName)
         End If
 
-        Dim item2 = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'ProgramTitle']")
-        If item2 IsNot Nothing Then
-            SetNodeAttribute(item2, "value", strProgramTitle)
+        Dim xmlProgramTitle = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'ProgramTitle']")
+        If xmlProgramTitle IsNot Nothing Then
+            SetNodeAttribute(xmlProgramTitle, "value", strProgramTitle)
         End If
 
         'PARENTAL CONTROLS
@@ -132,14 +132,14 @@ Imports System.IO
             MsgBox("The installation has found that parental controls cannot be enabled, due to the following error: " & strParentalControlsStatus & ". Parental Controls will be disabled.")
 
             ' If the key is absent from the config, the flag is left unwritten.
-            Dim item3 = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'DisableParentalControls']")
-            If item3 IsNot Nothing Then
-                SetNodeAttribute(item3, "value", "true")
+            Dim xmlDisableParentalControls = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'DisableParentalControls']")
+            If xmlDisableParentalControls IsNot Nothing Then
+                SetNodeAttribute(xmlDisableParentalControls, "value", "true")
             End If
         Else
-            Dim item3 = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'DisableParentalControls']")
-            If item3 IsNot Nothing Then
-                SetNodeAttribute(item3, "value", "false")
+            Dim xmlDisableParentalControls = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'DisableParentalControls']")
+            If xmlDisableParentalControls IsNot Nothing Then
+                SetNodeAttribute(xmlDisableParentalControls, "value", "false")
             End If
         End If
 
@@ -196,21 +196,21 @@ Imports System.IO
             End Select
         Next
 
-        Dim item4 = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'Language']")
+        Dim xmlLanguage = xmlConfig.SelectSingleNode("configuration/appSettings/add[@key = 'Language']")
         ' The Language key is updated if present, otherwise appended to appSettings; without
         ' appSettings nothing is written.
-        If item4 IsNot Nothing Then
-            SetNodeAttribute(item4, "value", Context.Parameters("Language"))
+        If xmlLanguage IsNot Nothing Then
+            SetNodeAttribute(xmlLanguage, "value", Context.Parameters("Language"))
         Else
             Dim xmlAppSettings As XmlNode = xmlConfig.SelectSingleNode("configuration/appSettings")
 
             If xmlAppSettings IsNot Nothing Then
-                item4 = xmlConfig.CreateElement("add")
+                xmlLanguage = xmlConfig.CreateElement("add")
 
-                SetNodeAttribute(item4, "key", "Language")
-                SetNodeAttribute(item4, "value", Context.Parameters("Language"))
+                SetNodeAttribute(xmlLanguage, "key", "Language")
+                SetNodeAttribute(xmlLanguage, "value", Context.Parameters("Language"))
 
-                xmlAppSettings.AppendChild(item4)
+                xmlAppSettings.AppendChild(xmlLanguage)
 
             End If
 
@@ -298,16 +298,16 @@ Imports System.IO
                 Dim xml As New XmlDocument
                 xml.Load(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Microsoft\eHome\ehshell.config")
 
-                Dim item = xml.SelectSingleNode("/eHomeConfig/ParentalControl")
+                Dim xmlParentalControl = xml.SelectSingleNode("/eHomeConfig/ParentalControl")
 
-                If item IsNot Nothing Then
+                If xmlParentalControl IsNot Nothing Then
                     ' "//" searches the whole document, not only under ParentalControl.
-                    Dim optionEnable = item.SelectSingleNode("//MPAA_Enable")
+                    Dim optionEnable = xmlParentalControl.SelectSingleNode("//MPAA_Enable")
 
                     If optionEnable IsNot Nothing Then
                         ' Any value other than exactly "false" (case-sensitive) counts as enabled.
                         If optionEnable.InnerText <> "false" Then
-                            Dim optionMaxAllowed = item.SelectSingleNode("//MPAA_MaxAllowed")
+                            Dim optionMaxAllowed = xmlParentalControl.SelectSingleNode("//MPAA_MaxAllowed")
 
                             If optionMaxAllowed IsNot Nothing Then
                                 Dim strMPAAValue = optionMaxAllowed.InnerText
