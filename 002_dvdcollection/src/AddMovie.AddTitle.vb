@@ -9,12 +9,12 @@ Partial Public Class AddMovie
     Private Sub AddTitle(ByVal strFolder As String, ByVal intDiscNumber As Integer)
         If strFolder = Nothing Then strFolder = ""
         If intDiscNumber = Nothing Then intDiscNumber = 0
-        Dim path As String = GetInstallPath()
+        Dim strInstallPath As String = GetInstallPath()
         Dim intBoxWidth, intBoxHeight, intGenreId, intDirectorId, intCertificationID, intTitleID, intActorID As Integer
         Dim objCon, strDvdRelease, objRes As Object
         Dim strCommand, strSql As String
         objCon = CreateObject("ADODB.Connection")
-        objCon.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & path & "dvdcollection.mdb")
+        objCon.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strInstallPath & "dvdcollection.mdb")
         objRes = CreateObject("ADODB.Recordset")
         'insert genre if there is one, otherwise, get id
         strSql = "SELECT intID FROM tblGenres WHERE nvcName = '" & SecureSQL(txtGenre.Text) & "'"
@@ -69,10 +69,10 @@ Partial Public Class AddMovie
                     ' DoEvents lets the status label repaint before the download blocks the UI
                     ' thread.
                     Application.DoEvents()
-                    Dim objSourceCode As WebClient = New WebClient()
+                    Dim objWebClient As WebClient = New WebClient()
                     Dim strPageContents As String = ""
                     Try
-                        Dim aryDirectorPage As Byte() = objSourceCode.DownloadData(strDirectorUrl)
+                        Dim aryDirectorPage As Byte() = objWebClient.DownloadData(strDirectorUrl)
                         lblStatus.Text = "Parsing director information..."
                         Application.DoEvents()
                         ' Download errors are swallowed and leave the page empty, which skips the
@@ -95,17 +95,17 @@ Partial Public Class AddMovie
                             'get director picture
                             lblStatus.Text = "Getting director image..."
                             Application.DoEvents()
-                            picActor.Image = Image.FromStream(objSourceCode.OpenRead(strPictureUrl))
+                            picActor.Image = Image.FromStream(objWebClient.OpenRead(strPictureUrl))
                             ' The file is named after the database id, so the same director always
                             ' maps to one file. The Photos folder must already exist under the
                             ' install path.
-                            Using objPhotoFile As Stream = File.Create(path & "Photos\Director" & intDirectorId & ".jpg")
+                            Using objPhotoFile As Stream = File.Create(strInstallPath & "Photos\Director" & intDirectorId & ".jpg")
                                 picActor.Image.Save(objPhotoFile, System.Drawing.Imaging.ImageFormat.Jpeg)
                             End Using
                             intDirectorImageWidth = picActor.Image.Width
                             intDirectorImageHeight = picActor.Image.Height
                             'save it in database
-                            strImageCommand = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(path & "Photos\Director" & intDirectorId & ".jpg") & "', nvcImageUrl = '" & SecureSQL(strPictureUrl) & "', intImageWidth = " & intDirectorImageWidth & ", intImageHeight = " & intDirectorImageHeight & " WHERE intID = " & intDirectorId
+                            strImageCommand = "UPDATE tblDirectors SET nvcImage = '" & SecureSQL(strInstallPath & "Photos\Director" & intDirectorId & ".jpg") & "', nvcImageUrl = '" & SecureSQL(strPictureUrl) & "', intImageWidth = " & intDirectorImageWidth & ", intImageHeight = " & intDirectorImageHeight & " WHERE intID = " & intDirectorId
                             objCon.Execute(strImageCommand)
                         End If
                     End If
@@ -182,10 +182,10 @@ Partial Public Class AddMovie
                             ' the second of five shows 2 and 5.
                             lblStatus.Text = Replace(Replace(LocalizationString(10068), "%1", intA + 1), "%2", lstActors.Items.Count)
                             Application.DoEvents()
-                            Dim objSourceCode As WebClient = New WebClient()
+                            Dim objWebClient As WebClient = New WebClient()
                             Dim strPageContents As String = ""
                             Try
-                                Dim aryActorPage As Byte() = objSourceCode.DownloadData(aryActorUrls(intA))
+                                Dim aryActorPage As Byte() = objWebClient.DownloadData(aryActorUrls(intA))
                                 lblStatus.Text = Replace(Replace(LocalizationString(10069), "%1", intA + 1), "%2", lstActors.Items.Count)
                                 Application.DoEvents()
                                 strPageContents = Encoding.Default.GetString(aryActorPage)
@@ -204,14 +204,14 @@ Partial Public Class AddMovie
                                     'get actor picture
                                     lblStatus.Text = Replace(Replace(LocalizationString(10070), "%1", intA + 1), "%2", lstActors.Items.Count)
                                     Application.DoEvents()
-                                    picActor.Image = Image.FromStream(objSourceCode.OpenRead(strPictureUrl))
-                                    Using objPhotoFile As Stream = File.Create(path & "Photos\Actor" & intActorID & ".jpg")
+                                    picActor.Image = Image.FromStream(objWebClient.OpenRead(strPictureUrl))
+                                    Using objPhotoFile As Stream = File.Create(strInstallPath & "Photos\Actor" & intActorID & ".jpg")
                                         picActor.Image.Save(objPhotoFile, System.Drawing.Imaging.ImageFormat.Jpeg)
                                     End Using
                                     intActorImageWidth = picActor.Image.Width
                                     intActorImageHeight = picActor.Image.Height
                                     'save it in database
-                                    strImageCommand = "UPDATE tblActors SET nvcImage = '" & SecureSQL(path & "Photos\Actor" & intActorID & ".jpg") & "', nvcImageUrl = '" & SecureSQL(strPictureUrl) & "', intImageWidth = " & intActorImageWidth & ", intImageHeight = " & intActorImageHeight & " WHERE intID = " & intActorID
+                                    strImageCommand = "UPDATE tblActors SET nvcImage = '" & SecureSQL(strInstallPath & "Photos\Actor" & intActorID & ".jpg") & "', nvcImageUrl = '" & SecureSQL(strPictureUrl) & "', intImageWidth = " & intActorImageWidth & ", intImageHeight = " & intActorImageHeight & " WHERE intID = " & intActorID
                                     objCon.Execute(strImageCommand)
                                 End If
                             End If
