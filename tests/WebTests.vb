@@ -113,6 +113,10 @@ Public Class WebTests
             Assert.Equal("Ann Director", objForm.txtDirector.Text)
             Assert.Equal("R", objForm.cmbMPAARating.SelectedItem)
             Assert.Equal("Al Star, Bea Lead, Cy Support, Dee Extra", Actors(objForm))
+            ' A rating cause that ends with the rating.
+            Assert.Empty(Answering(Sub() objForm.lstResults.SelectedIndex = 1))
+            Assert.Equal("PG-13", objForm.cmbMPAARating.SelectedItem)
+            Assert.Equal("Rated PG-13", objForm.txtMPAARatingCause.Text)
         End Using
     End Sub
 

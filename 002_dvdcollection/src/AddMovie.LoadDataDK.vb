@@ -195,6 +195,7 @@ Partial Public Class AddMovie
                                         ' "Rated R for violence" gives "R".
                                         inttemp = InStr(strMPAARatingCause, "Rated") + 6
                                         intPos = InStr(inttemp, strMPAARatingCause, " ")
+                                        If intPos = 0 Then intPos = Len(strMPAARatingCause) + 1
                                         strMPAARating = Mid(strMPAARatingCause, inttemp, intPos - inttemp)
                                     End If
                                 End If
